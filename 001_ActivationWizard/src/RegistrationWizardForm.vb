@@ -54,7 +54,7 @@ Public Class RegistrationWizardForm
 
     Private Sub Form_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        EulaBox.LoadFile(Activation_Component.RegistrationGlobals.EULA_path())
+        EulaBox.LoadFile(Activation_Component.RegistrationGlobals.EULA_path)
         TabControl1.BackColor = System.Drawing.Color.Transparent
     End Sub
 
@@ -202,7 +202,7 @@ Public Class RegistrationWizardForm
                     StatusBar.Text = "Please wait, connecting to remote server via internet"
                     StatusBar.Refresh()
                     Dim AReg As New AutoReg_Dev.AutoReg()
-                    AReg.Url = Activation_Component.RegistrationGlobals.ActivationServiceUrl() & "/AutoReg.asmx"
+                    AReg.Url = Activation_Component.RegistrationGlobals.ActivationServiceUrl & "/AutoReg.asmx"
 
                     Dim retstr As String
                     Try
@@ -214,7 +214,7 @@ Public Class RegistrationWizardForm
                             CountryBox.Text, _
                             CityBox.Text, _
                             Activation_Component.RegistrationGlobals.Channel_Version, _
-                            Activation_Component.RegistrationGlobals.OriginalInstallDate(), _
+                            Activation_Component.RegistrationGlobals.OriginalInstallDate, _
                             purToken, _
                             System.Environment.OSVersion.Version.ToString & " " & _
                             Activation_Component.RegistrationGlobals.OSname & _

@@ -129,7 +129,7 @@ Public Module Coding
 
         Dim TempStr As New StringBuilder
         For i = 0 To (Count - 1) \ 8
-            val = Marshal.ReadInt64(Src, i * 8)
+            val = BitConverter.ToInt64(Src, i * 8)
             TempStr.Append(Tocode22(val))
         Next i
         With TempStr
@@ -169,7 +169,7 @@ Public Module Coding
             val = Fromcode22(codei)
             BufferLen = (i + 1) * 8
             ReDim Preserve Dst(BufferLen - 1)
-            Marshal.WriteInt64(Dst, i * 8, val)
+            BitConverter.GetBytes(val).CopyTo(Dst, i * 8)
         Next
         Return BufferLen
     End Function

@@ -392,3 +392,18 @@ Public Module RegistrationGlobals
     End Sub
 
 End Module
+
+''' <summary>
+''' Values of RegistrationState. Open is the not-registered state; the wizard stores 2 to 4 as the
+''' user moves through its steps.
+''' </summary>
+Public Enum RegistryState As Byte
+    Open = 1
+End Enum
+
+''' <summary>
+''' Flag bits of LicenseType, as LicenseDescription reads them.
+''' </summary>
+Public Enum LicenseTypes As Integer
+    Trial = &H8000
+End Enum

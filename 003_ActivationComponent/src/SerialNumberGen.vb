@@ -26,7 +26,7 @@ Friend Module SerialNumberGen
                 hdsern = dd.SerialNumber
                 ' Writes the 32-bit volume serial in machine byte order to bytes 0-3. Bytes 4-7
                 ' stay zero.
-                Marshal.WriteInt32(hdsern_bytes, 0, CInt(hdsern))
+                BitConverter.GetBytes(CInt(hdsern)).CopyTo(hdsern_bytes, 0)
                 hdsern_string = Format(hdsern, "X8")
                 Exit For
             End If
@@ -95,7 +95,7 @@ Friend Module SerialNumberGen
                                 ' of the string.
                                 m = CLng(SafeSubstring(j, 0, k))
 
-                                Marshal.WriteInt64(buf, 0, m)
+                                BitConverter.GetBytes(m).CopyTo(buf, 0)
                                 ' The low four bytes of each number go to derivation bytes 4-7,
                                 ' 8-11 and 12-15.
                                 Array.Copy(buf, 0, SerialNumDerivation, (index * 4) + 4, 4)
@@ -103,7 +103,7 @@ Friend Module SerialNumberGen
                                 x = x Xor m
                                 j = SafeSubstring(j, k + 1)
                             Next
-                            Marshal.WriteInt64(buf, 0, x)
+                            BitConverter.GetBytes(x).CopyTo(buf, 0)
                             For index As Integer = 0 To 3
                                 _SystemSerialNumberB(index) = CType(_SystemSerialNumberB(index) Xor buf(index), Byte)
                             Next
@@ -147,9 +147,9 @@ Friend Module SerialNumberGen
         GenBitSequence(48, _product_id, bitsequence)
         ReDim _ProdSerialNumberB(7)
         BitShuffle(us, _ProdSerialNumberB, 48, True, bitsequence)
-        ' ReadInt64 needs all eight bytes. Bytes 6-7 are zeroed by the ReDim and cut off
+        ' ToInt64 needs all eight bytes. Bytes 6-7 are zeroed by the ReDim and cut off
         ' afterwards.
-        _ProdSerialNumber = Marshal.ReadInt64(_ProdSerialNumberB, 0)
+        _ProdSerialNumber = BitConverter.ToInt64(_ProdSerialNumberB, 0)
         ReDim Preserve _ProdSerialNumberB(5)
     End Sub
 

@@ -7,6 +7,18 @@ Module Common
     ''' </summary>
     Friend DaysInMonth() As Integer = New Integer() {0, 31, 28, 31, 30, 31, 30, 31, 31, 30, 31, 30, 31}
     Friend DeletionPolicies() As String = New String() {"no deletion", "delete oldest", "linear spread"}
+    ''' <summary>
+    ''' Job.Deletion_Policy holds the index into DeletionPolicies, so 0 ("no deletion") deletes nothing.
+    ''' </summary>
+    Friend Enum DeletionPolicy
+        First = 1
+        Calibrated = 2
+        Random
+        LiveRandom
+        PrelimRandom
+        Defined
+        Unknown
+    End Enum
     Friend KeepTypes() As String = New String() {"Files", "GBytes", "MBytes"}
     Friend NTbackup_Window_Values() As String = New String() {"Normal", "Hidden", "Minimized", "Maximized"}
 

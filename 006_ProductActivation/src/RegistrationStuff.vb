@@ -115,9 +115,9 @@ Public Module RegistrationStuff
         ' Bit 15 (&H8000) marks a freeware licence, which shows this notice at every start.
         If LicenseType And &H8000 Then
 
-            Dim form As OurMessageBox.OurMsgBox 'object demanded with display as modal
+            Dim form As OurMessageBox.PlainMsgBox 'object demanded with display as modal
             Dim msgtext As Object = "Thank you for using DorvaDex Enhanced Windows Backup." & vbCrLf & vbCrLf & "This software may be used free of charge permanently" & vbCrLf & vbCrLf & "If you like the software then we encourage you to contribute to the development of future great software by DorvaDex, by purchasing a license for a small fee at" & vbCrLf & vbCrLf & "http://www.dorvadex.example/buy.htm " & vbCrLf & vbCrLf & "Once licensed, you will not receive this message at startup"
-            form = New OurMessageBox.OurMsgBox("", msgtext, "Ok")
+            form = New OurMessageBox.PlainMsgBox("", msgtext, "Ok")
             form.ShowDialog()
 
         End If
@@ -144,7 +144,7 @@ Public Module RegistrationStuff
                 DriveDevID = drv.SerialNumber
                 ' The 32-bit volume serial goes into bytes 0-3 in native byte order. Bytes 4-7
                 ' stay zero.
-                Marshal.WriteInt32(DriveDevIDB, 0, CInt(DriveDevID))
+                BitConverter.GetBytes(CInt(DriveDevID)).CopyTo(DriveDevIDB, 0)
                 DriveSerial = Format(DriveDevID, "X8")
                 Exit For
             End If
@@ -446,12 +446,12 @@ Public Module RegistrationStuff
 
         'Combine Product ID and User Serial Number
         GenBitSequence(48, Product_ID)
-        ' Eight bytes are allocated so that ReadInt64 can read a whole Long.
+        ' Eight bytes are allocated so that ToInt64 can read a whole Long.
         ReDim ProdSerialNumberB(7)
         BitShuffle(tmp, ProdSerialNumberB, 48, True)
         ' Bytes 6 and 7 are zero here, so the Long holds just the 48 shuffled bits. The array is
         ' then cut back to 6 bytes.
-        ProdSerialNumber = Marshal.ReadInt64(ProdSerialNumberB, 0)
+        ProdSerialNumber = BitConverter.ToInt64(ProdSerialNumberB, 0)
         ReDim Preserve ProdSerialNumberB(5)
         WriteRegistryProdSerialNum(ProdSerialNumber)
 
@@ -571,12 +571,12 @@ Public Module RegistrationStuff
                 Select Case Fscath
                     Case FailReason_Expired
 #If Not No_Trial Then
-                        Dim form As OurMessageBox.OurMsgBox 'object demanded with display as modal
+                        Dim form As OurMessageBox.PlainMsgBox 'object demanded with display as modal
                         Dim msgtext As Object = "This software expired on " & ExpireDate.ToShortDateString & vbCrLf & vbCrLf & _
                             "To renew the software or purchase a different license, go to" & vbCrLf & _
                             "http://www.dorvadex.example/buy.htm " & vbCrLf & vbCrLf & _
                             "The Registration Wizard will now open at the Activation Step to allow you enter a new activation code which you will be emailed when you renew"
-                        form = New OurMessageBox.OurMsgBox("Expired", msgtext, "Ok")
+                        form = New OurMessageBox.PlainMsgBox("Expired", msgtext, "Ok")
                         form.ShowDialog()
 #End If
                 End Select

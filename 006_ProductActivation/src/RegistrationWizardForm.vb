@@ -184,7 +184,7 @@ Partial Class RegistrationWizardForm
                     Dim securereg As New AutoReg_Live.AutoReg
                     Dim Status As String
                     Try
-                        Status = securereg.Register(ProdSerialNumberB, Product_ID, Product_tag, AppVersionString, EmailBox.Text, CountryBox.Text, CityBox.Text, Channel_Version, OriginalInstallDate, PToken, Environment.OSVersion.Version.ToString & " " & OSname & OSedition, OS_SP_Level)
+                        Status = securereg.AutoReg(ProdSerialNumberB, Product_ID, Product_tag, AppVersionString, EmailBox.Text, CountryBox.Text, CityBox.Text, Channel_Version, OriginalInstallDate, PToken, Environment.OSVersion.Version.ToString & " " & OSname & OSedition, OS_SP_Level)
                     Catch ex As Exception
                         Status = "CLIENT- " & ex.Message
                         If Not ex.InnerException Is Nothing Then Status &= " " & ex.InnerException.Message

@@ -110,7 +110,7 @@ Public Module Updates
                         Dim msg2 = "New update/software available (" & CStr(U(i).Version_ID) & ") :" & vbCrLf _
                                 & vbCrLf & U(i).Product_Name & "  v" & SafeSubstring(U(i).Version, 0, 3) & vbCrLf _
                                 & vbCrLf & U(i).Description
-                        Dim MyBox As New OurMessageBox.OurMsgBox("Software Updates", msg2, "Not now", "Decline", "Download and Install")
+                        Dim MyBox As New OurMessageBox.PlainMsgBox("Software Updates", msg2, "Not now", "Decline", "Download and Install")
                         Select Case MyBox.ShowDialog()
                             Case DialogResult.OK
                                 ' Not Now

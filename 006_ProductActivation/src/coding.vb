@@ -34,7 +34,7 @@ Public Module Coding
                 val = Fromcode22(s)
                 delta = CInt((i + 1) * 8)
                 ReDim Preserve Dst(0 To delta - 1)
-                Marshal.WriteInt64(Dst, i * 8, val)
+                BitConverter.GetBytes(val).CopyTo(Dst, i * 8)
             Next
             ConvertFromcode22 = delta
         End Function
@@ -46,7 +46,7 @@ Public Module Coding
             Dim sb As System.Text.StringBuilder
             sb = New System.Text.StringBuilder
             For i = 0 To (Count - 1) \ 8
-                val = Marshal.ReadInt64(Src, (i * 8))
+                val = BitConverter.ToInt64(Src, (i * 8))
 
                 sb.Append(Tocode22(val))
 

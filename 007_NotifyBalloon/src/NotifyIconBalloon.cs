@@ -121,9 +121,10 @@ namespace NotifyBalloon
             {
                 return IntPtr.Zero;
             }
-            // The "handle" field is looked up on the base type of the window object, so it must be
-            // declared there.
-            return (IntPtr)GetField(window, "handle", window.GetType().BaseType);
+            // The "handle" field is looked up on the base type of the window object. A runtime whose
+            // NotifyIcon lacks these fields gives GetField's -1, which means no handle.
+            object handle = GetField(window, "handle", window.GetType().BaseType);
+            return handle is IntPtr ? (IntPtr)handle : IntPtr.Zero;
         }
 
     }

@@ -85,14 +85,14 @@ Public Class UpdatesWizardClass
                 If ui.RequiresAdmin And Not UserIsAdministrator Then
                     Msg += ControlChars.NewLine + ControlChars.NewLine + "This update requires that you are logged in as a user with administrator priveledges, " + _
                      "which you are not. Therefore this update will be postponed for now. To install the update, run Updates again when logged in as an administrator"
-                    Dim mb As New OurMsgBox("Software Updates", Msg, "Ok")
+                    Dim mb As New PlainMsgBox("Software Updates", Msg, "Ok")
                     mb.ShowDialog()
                     ui.NewStatus = 8
                     Continue For
                 End If
                 Dim r As DialogResult
                 Msg2 = Msg + ControlChars.NewLine + ControlChars.NewLine + ui.Description
-                Dim mbp As New OurMsgBox("Software Updates", Msg2, "Not now", "Decline", "Download and Install")
+                Dim mbp As New PlainMsgBox("Software Updates", Msg2, "Not now", "Decline", "Download and Install")
                 r = CType(mbp.ShowDialog(), DialogResult)
                 ' Any other result records nothing and does not count as an install.
                 Select Case r

@@ -22,6 +22,12 @@ Namespace AutoReg_Dev
             Return CType(results(0),String)
         End Function
 
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/DorvaDex/AutoReg/NewAutoRegister", RequestNamespace:="http://tempuri.org/DorvaDex/AutoReg", ResponseNamespace:="http://tempuri.org/DorvaDex/AutoReg", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function NewAutoRegister(<System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary")> ByVal ProdSerialNumber As Byte(), ByVal Product_ID As Integer, ByVal Product_Tag As String, ByVal Version As String, ByVal Email As String, ByVal Country As String, ByVal City As String, ByVal Channel_Version As String, ByVal Original_Install_Date As Date, ByVal Purchase_Token As Long, ByVal Windows_Version As String, ByVal OS_SP_level As String, ByVal SerialNumDerivation As String) As String
+            Dim results() As Object = Me.Invoke("NewAutoRegister", New Object() {ProdSerialNumber, Product_ID, Product_Tag, Version, Email, Country, City, Channel_Version, Original_Install_Date, Purchase_Token, Windows_Version, OS_SP_level, SerialNumDerivation})
+            Return CType(results(0),String)
+        End Function
+
         Public Function BeginAutoReg(ByVal ProdSerialNumber As Byte(), ByVal Product_ID As Integer, ByVal Product_Tag As String, ByVal Version As String, ByVal Email As String, ByVal Country As String, ByVal City As String, ByVal Channel_Version As String, ByVal Original_Install_Date As Date, ByVal Purchase_Token As Long, ByVal Windows_Version As String, ByVal OS_SP_level As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
             Return Me.BeginInvoke("AutoReg", New Object() {ProdSerialNumber, Product_ID, Product_Tag, Version, Email, Country, City, Channel_Version, Original_Install_Date, Purchase_Token, Windows_Version, OS_SP_level}, callback, asyncState)
         End Function
