@@ -309,10 +309,9 @@ Friend Module Engine
 
                     DeltaTime = (NewestTime.Ticks - OldestTime.Ticks) \ TimeSpan.TicksPerSecond
                     Dim DeltaT As Long
-                    ' Even spacing in seconds if NumToKeep files were spread from oldest to
+                    ' Even spacing in seconds if NumToRetain files were spread from oldest to
                     ' newest. Oldest and newest 10 days apart (864000 s) with 5 kept gives
-                    ' 216000 s. With NumToKeep = 1 it stays 0.
-                    If NumToKeep <> 1 Then DeltaT = DeltaTime \ (NumToKeep - 1)
+                    ' 216000 s. With NumToRetain = 1 it stays 0.
 
                     Dim NumToRetain As Integer
 
@@ -331,6 +330,7 @@ Friend Module Engine
                             Else
                                 NumToRetain = FileCount - 1
                             End If
+                            If NumToRetain <> 1 Then DeltaT = DeltaTime \ (NumToRetain - 1)
 
                             'sparse-retained
                             Dim retained(FIs.Length - 1) As Boolean

@@ -111,8 +111,8 @@ Public Module OptionsMod
       target_file = CStr(subkey_reg.GetValue("ZENNENEX"))
       target_file = target_file.TrimStart(trim_chars)
       ' Example: `"C:\App\ZenneNex.exe" /Q /START` loses its leading quote, is cut before the
-      ' first "/", then loses its trailing space and quote, leaving `C:\App\ZenneNex.exe`.
-      target_file = CommonToAll.SafeSubstring(target_file, 0, target_file.IndexOf("/"))
+      ' first " /", then loses its trailing space and quote, leaving `C:\App\ZenneNex.exe`.
+      target_file = CommonToAll.SafeSubstring(target_file, 0, target_file.IndexOf(" /"))
       target_file = target_file.TrimEnd(trim_chars)
       file_info = New System.IO.FileInfo(target_file)
       result = file_info.Exists

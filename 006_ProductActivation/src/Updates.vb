@@ -152,7 +152,7 @@ Public Module Updates
                     ' Done!
                     fs.Close()
 
-                    Dim fname = ("C:\" & U(i).Filename)
+                    Dim fname = (Left(System.Environment.SystemDirectory, 3) & U(i).Filename)
                     Dim FA As New FileInfo(fname)
                     If FA.Exists Then FA.Delete()
 
