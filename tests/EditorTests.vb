@@ -7,8 +7,7 @@ Public Class EditorTests
     <SetUp>
     Public Sub SetUp()
         FreshInstall()
-        Common.OurDataFolder = NewFolder()
-        Common.Curr = New Settings
+        FreshSettings()
         Common.Curr.Destination_Folder = NewFolder() & "\"
     End Sub
 

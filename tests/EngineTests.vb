@@ -12,10 +12,8 @@ Public Class EngineTests
     Public Sub SetUp()
         FreshInstall()
         NewLog()
-        Activation_Component.RegistrationGlobals.FirstRunNewVersion = False
-        Common.OurDataFolder = NewFolder()
+        FreshSettings()
         Dest = NewFolder()
-        Common.Curr = New Settings
         Common.Curr.Destination_Folder = Dest & "\"
         Common.Curr.NTbackup_Filepath = IO.Path.Combine(TestContext.CurrentContext.TestDirectory, "ntbackup.exe")
         Common.Curr.NTbackup_Window = 1

@@ -139,6 +139,16 @@ Public Module TestEnvironment
         Activation_Component.RegistrationGlobals.eProductSerialNumberMethod = 0
     End Sub
 
+    ''' <summary>
+    ''' Empty settings and a data folder of the test's own, as after a start that is not the first
+    ''' of a new version.
+    ''' </summary>
+    Public Sub FreshSettings()
+        Activation_Component.RegistrationGlobals.FirstRunNewVersion = False
+        ZenneNex.Common.OurDataFolder = NewFolder()
+        ZenneNex.Common.Curr = New ZenneNex.Settings
+    End Sub
+
     Public Function NewFolder() As String
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "ewbtest-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(folder)

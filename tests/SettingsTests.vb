@@ -8,9 +8,7 @@ Public Class SettingsTests
     Public Sub SetUp()
         FreshInstall()
         NewLog()
-        Activation_Component.RegistrationGlobals.FirstRunNewVersion = False
-        Common.OurDataFolder = NewFolder()
-        Common.Curr = New Settings
+        FreshSettings()
     End Sub
 
     <Test>
