@@ -34,10 +34,6 @@ Public Class UpdatesTests
         Return IO.File.ReadAllBytes(IO.Path.Combine(TestContext.CurrentContext.TestDirectory, "ntbackup.exe"))
     End Function
 
-    Private Shared Sub SetStatus(ByVal id As Integer, ByVal status As Byte)
-        WriteRegUpdate(id, status)
-    End Sub
-
     Private Shared Function Status(ByVal id As Integer) As Object
         Using k = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\DorvaDex\Updates")
             Return If(k Is Nothing, Nothing, k.GetValue(CStr(id)))
@@ -63,12 +59,12 @@ Public Class UpdatesTests
         ' Each stored status of update 11 and what the next count makes of it.
         Dim moves = {({4, 5, 1}), ({5, 6, 1}), ({6, 7, 0}), ({8, 4, 1})}
         For Each m In moves
-            SetStatus(11, CByte(m(0)))
+            WriteRegUpdate(11, CByte(m(0)))
             DoCheckUpdates(False, 0)
             Assert.That(CountUpdates(True), [Is].EqualTo(m(2)), "from status " & m(0))
             Assert.That(UpdateItems.Single(Function(u) u.Version_ID = 11).NewStatus, [Is].EqualTo(m(1)), "from status " & m(0))
         Next
-        SetStatus(11, CByte(UpdateStatusCode.u01_rejected))
+        WriteRegUpdate(11, CByte(UpdateStatusCode.u01_rejected))
         DoCheckUpdates(False, 0)
         Assert.That(CountUpdates(True), [Is].EqualTo(0), "a declined update is not offered again")
     End Sub
