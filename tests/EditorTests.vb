@@ -1,7 +1,7 @@
 Imports ZenneNex
 
 ''' <summary>
-''' The job editor, the selections editor and the main window's job list (004).
+''' The job editor, the selections editor and the main window's job list and status log (004, 005).
 ''' </summary>
 Public Class EditorTests
     <SetUp>
@@ -118,5 +118,25 @@ Public Class EditorTests
             Assert.That(answer.Seen, Has.One.Contains("The backup destination drive or network share does not exist."))
         End Using
         Assert.That(form.Destination_Folder.ForeColor, [Is].EqualTo(Color.Red))
+    End Sub
+
+    <Test>
+    Public Sub StatusLog_KeepsTheLast200LinesThatTheMainWindowReplaysNewestFirst()
+        Dim log As String = NewLog()
+        Logging.Logging.AddStatusMessage("hidden", True)
+        For i As Integer = 1 To 205
+            Logging.Logging.AddStatusMessage("line " & i)
+        Next
+        Dim form As New MainForm
+        Activate(form)
+        Logging.Logging.AddStatusMessage("after opening")
+        Logging.Logging.MainFormLog(Nothing)
+
+        Dim shown = form.ListBox1.Items.Cast(Of String)().Select(Function(t) t.Substring(t.IndexOf(" line ") + 1)).ToArray()
+        Assert.That(shown.Length, [Is].EqualTo(201))
+        Assert.That(shown(0), Does.EndWith(" after opening"))
+        Assert.That(shown.Skip(1), [Is].EqualTo(Enumerable.Range(6, 200).Reverse().Select(Function(i) "line " & i)))
+        Assert.That(IO.File.ReadAllLines(log).Length, [Is].EqualTo(207))
+        Assert.That(IO.File.ReadAllLines(log)(0), Does.EndWith(" hidden"))
     End Sub
 End Class

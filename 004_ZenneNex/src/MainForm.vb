@@ -375,7 +375,7 @@ Public Class MainForm
             ' outside it opens a gap between them.
             LogMutex.WaitOne()
             'Display log entries and add the handler.
-            If LogBufN = 200 Then idx = LogBufIn Else idx = 200
+            If LogBufN = 200 Then idx = LogBufIn - 1 Else idx = 200
             For n = 0 To LogBufN - 1
                 If idx >= 199 Then idx = 0 Else idx += 1
                 ' Each entry is inserted at the top, so the last one read ends up first. This

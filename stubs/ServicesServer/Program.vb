@@ -40,7 +40,8 @@ Module Program
     End Sub
 
     ''' <summary>
-    ''' Reads one HTTP request, answers it and closes the connection.
+    ''' Reads one HTTP request, answers it and closes the connection. The answer says so in both
+    ''' forms: through a proxy, Mono's client goes by Proxy-Connection when it reuses a connection.
     ''' </summary>
     Private Sub Serve(ByVal client As TcpClient)
         Using client
@@ -74,7 +75,8 @@ Module Program
             Console.WriteLine(requestLine & " -> " & status)
             Dim replyBytes() As Byte = Encoding.UTF8.GetBytes(reply)
             WriteText(stream, "HTTP/1.1 " & status & vbCrLf & "Content-Type: text/xml; charset=utf-8" & vbCrLf & _
-                      "Content-Length: " & replyBytes.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+                      "Content-Length: " & replyBytes.Length & vbCrLf & "Connection: close" & vbCrLf & _
+                      "Proxy-Connection: close" & vbCrLf & vbCrLf)
             stream.Write(replyBytes, 0, replyBytes.Length)
         End Using
     End Sub
