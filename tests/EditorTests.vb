@@ -139,4 +139,19 @@ Public Class EditorTests
         Assert.That(IO.File.ReadAllLines(log).Length, [Is].EqualTo(207))
         Assert.That(IO.File.ReadAllLines(log)(0), Does.EndWith(" hidden"))
     End Sub
+
+    <Test>
+    Public Sub SetupLogFile_KeepsTheDataFolderLogAndRemovesTheOldLogFolderWithItsFile()
+        Dim dataFolder As String = NewFolder()
+        GetType(Logging.Logging).GetField("OurDataFolder", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, dataFolder)
+        IO.Directory.CreateDirectory(dataFolder & "/Log")
+        IO.File.WriteAllText(dataFolder & "/Log/EWBlog.txt", "current")
+        Dim oldFolder As String = Application.StartupPath & "/Log"
+        IO.Directory.CreateDirectory(oldFolder)
+        IO.File.WriteAllText(oldFolder & "/EWBlog.txt", "old")
+
+        Logging.Logging.SetupLogFile()
+        Assert.That(IO.File.ReadAllText(Logging.Logging.LogFilePath), [Is].EqualTo("current"))
+        Assert.That(IO.Directory.Exists(oldFolder), [Is].False)
+    End Sub
 End Class

@@ -119,6 +119,21 @@ Public Class EngineTests
         StringAssert.Contains("Product not activated, code 1", LogText())
     End Sub
 
+    <Test>
+    Public Sub OnTimer_AStopTickDisposesTheTimerAndStartsNoJob()
+        Common.Curr.Jobs = {NewJob("Hourly job", "Hourly", Now.AddHours(-3))}
+        Dim stopping As New TimerStateObjClass
+        stopping.TimerStop = True
+        stopping.TimerReference = New Threading.Timer(Sub(o) Return, Nothing, Threading.Timeout.Infinite, Threading.Timeout.Infinite)
+        ' Thirty ticks take in at least one that would look for a due job.
+        For tick As Integer = 1 To 30
+            OnTimer(stopping)
+        Next
+        Assert.That(stopping.TimerReference, [Is].Null)
+        Assert.That(Common.Curr.Jobs(0).File_Index, [Is].EqualTo(1), "no job started")
+        StringAssert.Contains("Backup Engine Stopped", LogText())
+    End Sub
+
     Private Sub WriteSelections(ByVal jobName As String, ByVal ParamArray lines() As String)
         IO.Directory.CreateDirectory(Common.OurDataFolder & "\Selections")
         IO.File.WriteAllText(Common.OurDataFolder & "\Selections\" & jobName & ".bks", String.Join(vbCrLf, lines) & vbCrLf, Text.Encoding.Unicode)
@@ -147,6 +162,17 @@ Public Class EngineTests
         End Using
         Assert.That(Common.Curr.Jobs(0).File_Index, [Is].EqualTo(2))
         Assert.That(Common.Curr.Jobs(0).Last_Run, [Is].EqualTo(Now).Within(TimeSpan.FromMinutes(1)))
+    End Sub
+
+    <Test>
+    Public Sub RunJob_ABackupProgramThatCannotStart_IsLoggedAndFreesTheEngine()
+        WriteSelections("Nightly", NewFolder() & "\")
+        Common.Curr.Jobs = {NewJob("Nightly", "Daily", Now.AddDays(-1), "01:00")}
+        Common.Curr.NTbackup_Filepath = IO.Path.Combine(TestContext.CurrentContext.TestDirectory, "EULA.rtf")
+
+        RunJob(0, " (Run Now)")
+        Assert.That(WaitFor(Function() Not Backup_Running, 60), [Is].True)
+        StringAssert.Contains("Cannot run the backup program: ", LogText())
     End Sub
 
     <Test>

@@ -232,6 +232,7 @@ Public NotInheritable Class ServicesStandIn
     ''' </summary>
     Public Sub AddUpdate(ByVal id As Integer, ByVal tag As String, ByVal filename As String, ByVal content() As Byte, _
                          ByVal mandatory As Boolean, ByVal silent As Boolean)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(IO.Path.Combine(UpdatesFolder, filename)))
         IO.File.WriteAllBytes(IO.Path.Combine(UpdatesFolder, filename), content)
         IO.File.WriteAllLines(IO.Path.Combine(UpdatesFolder, id & ".update"), New String() { _
             "Version_ID=" & id, "Filename=" & filename, "Product_Tag=" & tag, "Product_Name=Enhanced Windows Backup", _

@@ -81,7 +81,8 @@ Public Class ProductActivationTests
         ReDim Preserve installer(1500000)
         Services.AddUpdate(61, "ZENNENEX", "later61.exe", New Byte(99) {}, False, False)
         Services.AddUpdate(62, "ZENNENEX", "declined62.exe", New Byte(99) {}, False, False)
-        Services.AddUpdate(63, "ZENNENEX", "mandatory63.exe", installer, True, False)
+        ' The catalog's name has a folder part; the download keeps the name alone.
+        Services.AddUpdate(63, "ZENNENEX", "v63\mandatory63.exe", installer, True, False)
         Using answer As New DialogAnswerer(DialogResult.Cancel)
             Start()
         End Using

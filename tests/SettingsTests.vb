@@ -49,8 +49,7 @@ Public Class SettingsTests
     End Sub
 
     <Test>
-    Public Sub Load_XML_DiscardsAFileThatIsNotXml()
-        IO.File.WriteAllText(Common.OurDataFolder & "\EWB_Config.xml", "Jobs: nightly, weekly")
+    Public Sub Load_XML_WithoutAFileLoadsTheDefaultsAndKeepsAFileThatIsNotXml()
         ' Keeps the thread that re-checks the Run key 30 seconds later out of the test.
         OptionsMod.RegAddCheckPending = True
         Try
@@ -68,6 +67,15 @@ Public Class SettingsTests
         Finally
             OptionsMod.RegAddCheckPending = False
         End Try
+
+        ' A file that is there but is not XML ends the start and stays for the user to mend.
+        Dim file As String = Common.OurDataFolder & "\EWB_Config.xml"
+        IO.File.WriteAllText(file, "Jobs: nightly, weekly")
+        Using answer As New DialogAnswerer(DialogResult.OK)
+            Assert.That(Sub() Load_XML(), Throws.Exception.With.Message.StartsWith("The configuration file " & file & " could not be read."))
+            Assert.That(answer.Seen, [Is].Empty)
+        End Using
+        Assert.That(IO.File.ReadAllText(file), [Is].EqualTo("Jobs: nightly, weekly"))
     End Sub
 
     Private Shared Function RunValue() As Object

@@ -74,13 +74,36 @@ Public Class UpdatesTests
         Dim content(100000) As Byte
         Dim rnd As New Random(5)
         rnd.NextBytes(content)
-        Services.AddUpdate(31, "ZENNENEX", "big31.bin", content, False, False)
+        ' The catalog's name has a folder part; the download folder keeps the name alone.
+        Services.AddUpdate(31, "ZENNENEX", "v31\big31.bin", content, False, False)
         DoCheckUpdates(False, 0)
 
         Dim filepath As String = Nothing
         Assert.That(DownloadOneUpdate(UpdateItems(0), filepath, False), [Is].EqualTo("Ok"))
+        Assert.That(IO.Path.GetFileName(filepath), [Is].EqualTo("big31.bin"))
         Assert.That(IO.File.ReadAllBytes(filepath), [Is].EqualTo(content))
         IO.File.Delete(filepath)
+    End Sub
+
+    <Test>
+    Public Sub OurQueue_CountIsTheNumberOfItemsQueued()
+        Dim queue As New OurQueue(10)
+        queue.Enqueue(3)
+        queue.Enqueue(4)
+        queue.Dequeue()
+        Assert.That(CType(queue, ICollection).Count, [Is].EqualTo(1))
+    End Sub
+
+    <Test>
+    Public Sub DownloadProgress_AStalledDownloadKeepsShowingProgress()
+        Using progress As New Updates_Wizard.DownloadProgress("71", 100000L)
+            progress.UpdateProgress(0)
+            progress.UpdateProgress(0)
+            ' The rates are worked out from the third call, a second after the first.
+            Threading.Thread.Sleep(1100)
+            Assert.That(progress.UpdateProgress(0), [Is].False)
+            Assert.That(progress.Text, [Is].EqualTo("Downloading 0%"))
+        End Using
     End Sub
 
     <Test>
@@ -106,6 +129,14 @@ Public Class UpdatesTests
         Assert.That(Status(41), [Is].EqualTo(CStr(CByte(UpdateStatusCode.u02_installed))))
         StringAssert.Contains("AUCI 41 done", LogText())
         Assert.That(NextUpdatesCheck, [Is].EqualTo(Now.AddDays(1)).Within(TimeSpan.FromMinutes(1)))
+
+        ' A later check installs a new one and leaves the installed one as it is.
+        Services.AddUpdate(43, "ZENNENEX", "silent43.exe", Installer(), True, True)
+        NextUpdatesCheck = Now.AddDays(-1)
+        AutoUpdateCheck(True, 0)
+        Assert.That(WaitFor(Function() UpdatingInProgress = 0), [Is].True)
+        Assert.That(Status(43), [Is].EqualTo(CStr(CByte(UpdateStatusCode.u02_installed))))
+        Assert.That(Status(41), [Is].EqualTo(CStr(CByte(UpdateStatusCode.u02_installed))))
     End Sub
 
     <Test>

@@ -8,8 +8,7 @@ Public Module AutoUpdates
 
     Public Function AutoUpdateCheck(ByVal NotifyOnUserUpdates As Boolean, ByVal _AppCyclesCompleted As Integer)
 
-        UpdatingInProgress += 1
-        If UpdatingInProgress = 1 Then
+        If Interlocked.Increment(UpdatingInProgress) = 1 Then
 
             Dim time_to_check As Integer
             If NextUpdatesCheck.Ticks = 0 OrElse Now.Ticks <= NextUpdatesCheck.Ticks Then
@@ -46,13 +45,13 @@ Public Module AutoUpdates
 
         End If
 
-        UpdatingInProgress -= 1
+        Interlocked.Decrement(UpdatingInProgress)
 
     End Function
 
 
     Public Sub ScheduleSMUpdatesThread()
-        UpdatingInProgress += 1
+        Interlocked.Increment(UpdatingInProgress)
         SilManUpdThread = New Thread(AddressOf AutoUpdates.InstallSMUpdatesThread)
         SilManUpdThread.Name = "Zennenex_SilManUpd"
         SilManUpdThread.Start()
@@ -77,7 +76,7 @@ Public Module AutoUpdates
                 End If
             End If
         Next
-        UpdatingInProgress -= 1
+        Interlocked.Decrement(UpdatingInProgress)
     End Sub
 
 End Module

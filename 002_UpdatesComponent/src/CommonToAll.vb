@@ -37,7 +37,7 @@ Friend Module CommonToAll
         Catch ' if we fail because of permissions or some other reason
 
         End Try
-        subKey.Close()
+        If subKey IsNot Nothing Then subKey.Close()
         key.Close()
         Return spLevel
     End Function

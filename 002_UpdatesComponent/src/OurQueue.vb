@@ -88,7 +88,7 @@ Public Class OurQueue
 
     Public ReadOnly Property Count() As Integer Implements System.Collections.ICollection.Count
         Get
-            Return Size
+            Return num
         End Get
     End Property
 

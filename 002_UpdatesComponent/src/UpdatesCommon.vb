@@ -40,7 +40,7 @@ Public Module UpdatesCommon
         Dim result As String
         Try
             Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
-            Dim asmversion As Object = SafeSubstring(asm.FullName, asm.FullName.IndexOf("Version=") + 8, 8)
+            Dim asmversion As Object = asm.GetName.Version.ToString
             result = ws.CheckUpdates(Product_ID, Product_tag, ProdSerialNumberB, AppVersion, asmversion, _
                      Environment.OSVersion.Version.ToString & " " & OSname & OSedition, OS_SP_Level, _
                      Now, CheckUpdatesAuto, ups, _AppCyclesCompleted)
@@ -71,10 +71,14 @@ Public Module UpdatesCommon
                         Else
                             ui.OldStatus = St(CType(x, Integer))
                         End If
+                        ' A status that no later step moves is kept as it is stored.
+                        ui.NewStatus = ui.OldStatus
                     Next
                 End If
                 Redim UpdateItems(ups.length-1)
                 ups.CopyTo(UpdateItems, 0)
+            Else
+                UpdateItems = Nothing
             End If
         Else
             Logging.AddStatusMessage("Check for updates unusual reply: " & result, False)
@@ -220,7 +224,7 @@ Public Module UpdatesCommon
         Thread.Sleep(1000)
 
         Try
-            Dim p As String = DirPart & ui.Filename
+            Dim p As String = DirPart & Path.GetFileName(ui.Filename)
             Dim infi As New FileInfo(p)
             If infi.Exists Then
                 infi.Delete()
@@ -233,7 +237,7 @@ Public Module UpdatesCommon
             Return msg
         End Try
 
-        filepath = DirPart & ui.Filename
+        filepath = DirPart & Path.GetFileName(ui.Filename)
         Return "Ok"
 
     End Function
@@ -304,7 +308,7 @@ Public Module UpdatesCommon
                                         " completed download ok")
             BufferState(i) = BufferStates.Filled
         End While
-        ThreadsFinished += 1
+        Interlocked.Increment(ThreadsFinished)
     End Sub
 
     Public Function InstallUpdate(ByVal ui As CheckUpdates.UpdateItem, ByRef filepath As String) As String
@@ -422,6 +426,9 @@ Public Module UpdatesCommon
             k4.Close()
             k2.Close()
             k1.Close()
+        Else
+            If Not k4 Is Nothing Then k4.Close()
+            If Not k2 Is Nothing Then k2.Close()
         End If
     End Sub
 
@@ -445,6 +452,9 @@ Public Module UpdatesCommon
                 Index(i) = CType(vn(i), Integer)
             Next
         Catch
+            If Not k5 Is Nothing Then k5.Close()
+            If Not k4 Is Nothing Then k4.Close()
+            If Not k2 Is Nothing Then k2.Close()
             Return False
         End Try
 

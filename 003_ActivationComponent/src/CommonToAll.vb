@@ -33,7 +33,7 @@ Friend Module CommonToAll
             ReadRegSPlevel = CStr(cv.GetValue("CSDVersion"))
         Catch
         End Try
-        cv.Close()
+        If cv IsNot Nothing Then cv.Close()
         lm.Close()
     End Function
 

@@ -273,7 +273,7 @@ Public Module RegistrationGlobals
             OS_SP_Level = CStr(cv.GetValue("CSDVersion"))
         Catch
         Finally
-            cv.Close()
+            If cv IsNot Nothing Then cv.Close()
             lm.Close()
         End Try
     End Sub

@@ -23,9 +23,7 @@ Public Class About
         Dim thisAssembly As [Assembly] = [Assembly].GetEntryAssembly()
 
         Dim cS As String
-        ' Takes at most 8 characters after "Version=" in the entry assembly's full name;
-        ' SafeSubstring shortens the count if the name ends sooner.
-        Dim Ver As Object = SafeSubstring(thisAssembly.FullName, thisAssembly.FullName.IndexOf("Version=") + 8, 8)
+        Dim Ver As Object = thisAssembly.GetName.Version.ToString
 
         ' The designer text holds literal "\r" markers, which become real line breaks here before
         ' the version, serial number and licence are appended.

@@ -49,7 +49,7 @@ Module CommonToAll
         Catch ex As Exception
         End Try
 
-        regSubKey.Close()
+        If regSubKey IsNot Nothing Then regSubKey.Close()
         regKey.Close()
 
         Return RetVal

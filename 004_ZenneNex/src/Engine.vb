@@ -391,7 +391,12 @@ Friend Module Engine
                         this_message = "Deleting old backup file " & FIs(victim).Name
                         AddStatusMessage(this_message, False)
 
-                        FIs(victim).Delete()
+                        Try
+                            FIs(victim).Delete()
+                        Catch ex As Exception
+                            AddStatusMessage("Could not delete old backup file " & FIs(victim).Name & ": " & ex.Message, False)
+                            Exit While
+                        End Try
                         deleted(victim) = True
                         FileCount -= 1
                         TotalBytes -= FIs(victim).Length
@@ -457,7 +462,13 @@ Friend Module Engine
         proc.StartInfo.WindowStyle = CType(Curr.NTbackup_Window, ProcessWindowStyle)
 
         Dim Start_Time As Long = Now.Ticks
-        proc.Start()
+        Try
+            proc.Start()
+        Catch ex As Exception
+            AddStatusMessage("Cannot run the backup program: " & ex.Message, False)
+            Backup_Running = False
+            Exit Sub
+        End Try
 
         proc.WaitForExit()
 
@@ -573,10 +584,13 @@ Friend Module Engine
         Dim SO As TimerStateObjClass = DirectCast(_SO, TimerStateObjClass)
 
         If SO.TimerStop Then
+            ' A callback that was already queued finds the timer gone.
+            If SO.TimerReference Is Nothing Then Exit Sub
             SO.TimerReference.Dispose()
             SO.TimerReference = Nothing
 
             AddStatusMessage("Backup Engine Stopped", False)
+            Exit Sub
         End If
 
         TimerCount = TimerCount + 1

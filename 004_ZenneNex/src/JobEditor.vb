@@ -28,7 +28,7 @@ Public Class JobEditor
             ' fails on length and "24:00" fails on the hour.
             If Not (TimeBox.Text.Length = 5 And Val(Microsoft.VisualBasic.Left(TimeBox.Text, 2)) >= 0 _
             And Val(Microsoft.VisualBasic.Left(TimeBox.Text, 2)) < 24 And Val(Mid(TimeBox.Text, 4, 2)) >= 0 And _
-            Val(Mid(TimeBox.Text, 4, 2)) < 60 And Mid(TimeBox.Text, 3, 1) = ":") Then
+            Val(Mid(TimeBox.Text, 4, 2)) < 60 And TimeBox.Text Like "##:##") Then
                 TimeValid = False
                 MessageBox.Show("Time setting is invalid or not set. Format is hh:mm", Product_name, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 TimeBox.Focus()

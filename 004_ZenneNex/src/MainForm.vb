@@ -138,6 +138,7 @@ Public Class MainForm
         SelectionsEditorCount += 1
         SE.ShowDialog()
         SelectionsEditorCount -= 1
+        SE.Dispose()
 
     End Sub
 
@@ -504,21 +505,21 @@ Public Class MainForm
 
     Private Sub RunUpdateWizard()
         UpWiz.DoWizardUpdateCheck(AppCyclesCompleted)
+        Threading.Interlocked.Decrement(Updates_Component.UpdatesCommon.UpdatingInProgress)
     End Sub
 
     Private Sub MenuHelpUpdates_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuHelpUpdates.Click
 
         ' The counter acts as a gate. Only the caller that raises it to 1 starts the wizard
-        ' thread.
-        Updates_Component.UpdatesCommon.UpdatingInProgress += 1
-        If Updates_Component.UpdatesCommon.UpdatingInProgress = 1 Then
+        ' thread, which lowers it again when the wizard ends.
+        If Threading.Interlocked.Increment(Updates_Component.UpdatesCommon.UpdatingInProgress) = 1 Then
             UpdateWizardThread = New Threading.Thread(AddressOf RunUpdateWizard)
             UpdateWizardThread.Name = "Update_Wizard"
             UpdateWizardThread.Start()
         Else
             MessageBox.Show("Enhanced Windows Backup is already performing updating in the background.", "Updating", MessageBoxButtons.OK)
+            Threading.Interlocked.Decrement(Updates_Component.UpdatesCommon.UpdatingInProgress)
         End If
-        Updates_Component.UpdatesCommon.UpdatingInProgress -= 1
     End Sub
 
     Private Sub Nag_Screen()
@@ -546,8 +547,7 @@ Public Class MainForm
         If Not StartupLaunch Then
             ' Same gate as the Updates menu. Here the wizard runs on the UI thread before the form
             ' finishes loading.
-            UpdatesCommon.UpdatingInProgress += 1
-            If UpdatesCommon.UpdatingInProgress = 1 And UpdatesCommon.UserUpdatesCount > 0 Then
+            If Threading.Interlocked.Increment(UpdatesCommon.UpdatingInProgress) = 1 And UpdatesCommon.UserUpdatesCount > 0 Then
 
                 Dim Pmb As OurMessageBox.PlainMsgBox
 
@@ -557,7 +557,7 @@ Public Class MainForm
                 End If
             End If
 
-            UpdatesCommon.UpdatingInProgress -= 1
+            Threading.Interlocked.Decrement(UpdatesCommon.UpdatingInProgress)
         End If
         If RegistrationGlobals.BetaVersion > 0 Then
             Me.Text &= " BETA" & RegistrationGlobals.BetaVersion
@@ -642,8 +642,10 @@ done:
                     str = g.SelectedPath
                     If Not str.EndsWith("\") Then str = str & "\"
                 Case DialogResult.Cancel
+                    g.Dispose()
                     GoTo done
             End Select
+            g.Dispose()
         Loop Until Validate_Dest_Folder(str)
 
         Curr.Destination_Folder = str
@@ -667,6 +669,7 @@ done:
         SelectionsEditorCount += 1
         SE.ShowDialog()
         SelectionsEditorCount -= 1
+        SE.Dispose()
         Job_List.Focus()
 
     End Sub

@@ -215,6 +215,9 @@ Module Settings1
             xmlDoc.Load(F)
             ok = True
         Catch ex As Exception
+            ' A file that is there but can't be read is left as it is: loading the defaults over
+            ' it would overwrite the stored jobs at the next save.
+            If IO.File.Exists(F) Then Throw New Exception("The configuration file " & F & " could not be read. " & ex.Message, ex)
             If Not RegistrationGlobals.FirstRunNewVersion Then
                 Dim m As Object = "The configuration file could not be found." & vbCrLf & vbCrLf & "If this is the first time that you have used Enhanced Windows Backup, then don't worry, click Continue. The configuration that you create will be saved automatically and you will not see this message again."
                 Dim box As New OurMessageBox.PlainMsgBox("Warning", m, "Continue", "Exit")

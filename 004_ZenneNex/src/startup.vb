@@ -114,8 +114,7 @@ Public Class Startup
         'get product version from assembly info instad of as a constant as this can get out of date
 
         Dim ourassembly As System.Reflection.Assembly = System.Reflection.Assembly.GetEntryAssembly()
-        ' Adding 8 skips the eight characters of "Version=" so the text after it is taken.
-        head = "Enhanced Windows Backup v" & SafeSubstring(ourassembly.FullName, ourassembly.FullName.IndexOf("Version=") + 8, 8)
+        head = "Enhanced Windows Backup v" & ourassembly.GetName.Version.ToString
         AddStatusMessage(head & " starting", False)
 
         'pick up command lines

@@ -74,6 +74,6 @@ Public Module Logging
 
         'Get rid of old location
         Dim LogDir2 As New System.IO.DirectoryInfo(Application.StartupPath & "\Log")
-        If LogDir2.Exists Then LogDir2.Delete()
+        If LogDir2.Exists Then LogDir2.Delete(True)
     End Sub
 End Module

@@ -368,7 +368,7 @@ Public Module RegistrationStuff
         Catch ex As Exception
             ' Windows 95(98) safety
         End Try
-        rkeyMSWindowsCurr.Close()
+        If rkeyMSWindowsCurr IsNot Nothing Then rkeyMSWindowsCurr.Close()
         rkeyLocalMach.Close()
     End Sub
 

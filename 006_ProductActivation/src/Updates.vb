@@ -20,7 +20,7 @@ Public Module Updates
             Dim a As System.Reflection.Assembly
             a = System.Reflection.Assembly.GetExecutingAssembly
             Dim Vd As Object
-            Vd = SafeSubstring(a.FullName, a.FullName.IndexOf("Version=") + 8, 8)
+            Vd = a.GetName.Version.ToString
             Dim U() As Product_Activation.CheckUpdates_Live.UpdateItem
             result = CheckUpdates.CheckUpdates(Product_ID, Product_tag, ProdSerialNumberB, AppVersionString, CType(Vd, String), System.Environment.OSVersion.Version.ToString & " " & OSname & OSedition, OS_SP_Level, Now, CheckUpdatesAuto, U)
             If result.StartsWith("Ok") = False Then
@@ -134,7 +134,7 @@ Public Module Updates
                 If UpStat >= 5 Then
                     ' Download!
                     Dim T = (Left(System.Environment.SystemDirectory, 3) & "ss8371682930.dat")
-                    Dim fs = File.Open(T, FileMode.Create, FileAccess.Write)
+                    Using fs = File.Open(T, FileMode.Create, FileAccess.Write)
                     Dim buffer(1024 * 1024) As Byte  ' Chunk size
                     Dim DU As New Product_Activation.DownloadUpdate_Live.DownloadUpdate
                     Dim offset As Long = 0
@@ -151,8 +151,9 @@ Public Module Updates
                     Loop
                     ' Done!
                     fs.Close()
+                    End Using
 
-                    Dim fname = (Left(System.Environment.SystemDirectory, 3) & U(i).Filename)
+                    Dim fname = (Left(System.Environment.SystemDirectory, 3) & Path.GetFileName(U(i).Filename))
                     Dim FA As New FileInfo(fname)
                     If FA.Exists Then FA.Delete()
 
@@ -175,7 +176,8 @@ Public Module Updates
                     Dim FD As New FileInfo(fname)
                     If FD.Exists Then FD.Delete()
 
-                    WriteRegUpdate(CInt(U(i).Version_ID), 2)
+                    ' A failed install keeps its "install started" status, so it is retried next time.
+                    If Proc.ExitCode = 0 Then WriteRegUpdate(CInt(U(i).Version_ID), 2)
                 End If
             Next
             AddStatusMessage("Updating finished: " & count_FirstInstall & " new updates, " & count_PreviouslyPostponed & " previously postponed, " & count_M1 & " first installs, " & count_Retried & " retried installs, " & count_OtherDone & " already installed, " & count_RejectedByUser & " rejected, " & count_Failures & " failed, " & count_PostponedNow & " postponed.")
@@ -215,6 +217,9 @@ Public Module Updates
                 h(i) = CInt(UpdatesNames(i))
             Next
         Catch
+            If UP IsNot Nothing Then UP.Close()
+            If SS IsNot Nothing Then SS.Close()
+            If LM IsNot Nothing Then LM.Close()
             Return False
         End Try
 

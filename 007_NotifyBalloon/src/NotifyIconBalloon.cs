@@ -95,7 +95,7 @@ namespace NotifyBalloon
             var members = type.GetMember(fieldName,
                 System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic);
             if (members.Length == 0)
-                return -1;
+                return null;
             // Assumes the first matching member is a field; a property or method of that name
             // throws InvalidCastException.
             var field = (System.Reflection.FieldInfo)members[0];
@@ -122,7 +122,7 @@ namespace NotifyBalloon
                 return IntPtr.Zero;
             }
             // The "handle" field is looked up on the base type of the window object. A runtime whose
-            // NotifyIcon lacks these fields gives GetField's -1, which means no handle.
+            // NotifyIcon lacks these fields gives GetField's null, which means no handle.
             object handle = GetField(window, "handle", window.GetType().BaseType);
             return handle is IntPtr ? (IntPtr)handle : IntPtr.Zero;
         }

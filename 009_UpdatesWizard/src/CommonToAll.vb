@@ -40,7 +40,7 @@ Module CommonToAll
             retval = CType(RegKey.GetValue("CSDVersion"), String)
         Catch
         End Try
-        RegKey.Close()
+        If RegKey IsNot Nothing Then RegKey.Close()
         RegLMKey.Close()
         Return retval
     End Function

@@ -73,7 +73,7 @@ Public Class DownloadProgress
             Dim TimeTakenSecs As Integer = CInt(Now.Ticks \ 10000000 - Started.Ticks \ 10000000)
             Dim BytesLeft As Long = TotalBytes - DownloadedBytes
             Dim CurrentBytesPerSec As Integer = CInt(DownloadedBytes \ (TimeTakenSecs + 1))
-            ProgressLabel2.Text = "Estimated time left  " + TimeStr(BytesLeft \ CurrentBytesPerSec)
+            If CurrentBytesPerSec > 0 Then ProgressLabel2.Text = "Estimated time left  " + TimeStr(BytesLeft \ CurrentBytesPerSec)
             ProgressLabel3.Text = "Transfer rate  " + SizeStr(CurrentBytesPerSec) + "/Sec"
         End If
         Me.Refresh()

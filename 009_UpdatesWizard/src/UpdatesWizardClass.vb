@@ -193,8 +193,7 @@ Public Class UpdatesWizardClass
     ''' </summary>
     Public Sub StartupUpdateCheck(ByVal _AppCyclesCompleted As Integer)
         AutoUpdateCheck(False, _AppCyclesCompleted)
-        UpdatingInProgress += 1
-        If UpdatingInProgress = 1 And UserUpdatesCount > 0 Then
+        If Threading.Interlocked.Increment(UpdatingInProgress) = 1 And UserUpdatesCount > 0 Then
             Dim mbp As New PlainMsgBox("Updates Available", "There are software updates available from DorvaDex, would you like to review them now ?", _
              "Yes", "No")
             Dim r As DialogResult
@@ -204,12 +203,12 @@ Public Class UpdatesWizardClass
                 If DoWizardUpdateCheck(_AppCyclesCompleted) > 0 Then
                     MessageBox.Show("Updates were installed. Enhanced Windows Backup will now exit. Please restart.")
                     ' Decremented here because the throw skips the decrement below.
-                    UpdatingInProgress -= 1
+                    Threading.Interlocked.Decrement(UpdatingInProgress)
                     Throw New Exception("Ok")
                 End If
             End If
         End If
-        UpdatingInProgress -= 1
+        Threading.Interlocked.Decrement(UpdatingInProgress)
     End Sub
 
 End Class
