@@ -6,7 +6,7 @@
 set -eu
 here=$(cd "$(dirname "$0")" && pwd)
 bash "$here/stubs/windows-registry.sh"
-cd "$here/004_ZenneNex/src/bin/Debug/net48"
+cd "$here/ZenneNex/src/bin/Debug/net48"
 # The single-instance check looks for processes named ZenneNex. Under Mono a process is named after
 # the runtime's executable, so the runtime runs here under that name.
 cp -u "$(readlink -f "$(command -v mono)")" ZenneNex

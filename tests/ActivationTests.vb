@@ -2,8 +2,9 @@ Imports Activation_Component
 Imports Activation_Component.RegistrationGlobals
 
 ''' <summary>
-''' The activation state that the program's start builds (003), and the registration wizard that it
-''' shows while the product is not activated (001). No test makes an activation code.
+''' The activation state that the program's start builds (ActivationComponent), and the
+''' registration wizard that it shows while the product is not activated (ActivationWizard). No
+''' test makes an activation code.
 ''' </summary>
 Public Class ActivationTests
     <SetUp>

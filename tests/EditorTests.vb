@@ -1,7 +1,7 @@
 Imports ZenneNex
 
 ''' <summary>
-''' The job editor, the selections editor and the main window's job list and status log (004, 005).
+''' The job editor, the selections editor and the main window's job list and status log (ZenneNex, Logging).
 ''' </summary>
 Public Class EditorTests
     <SetUp>

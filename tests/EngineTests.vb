@@ -2,7 +2,7 @@ Imports ZenneNex
 Imports ZenneNex.Engine
 
 ''' <summary>
-''' The backup engine (004): which job is due, the destination checks, the product check at start,
+''' The backup engine (ZenneNex): which job is due, the destination checks, the product check at start,
 ''' running a job through the backup stand-in, and deleting old backups.
 ''' </summary>
 Public Class EngineTests

@@ -1,7 +1,7 @@
 Imports Product_Activation
 
 ''' <summary>
-''' The older activation and updates library (006) through its public entries and its wizard, with
+''' The older activation and updates library (ProductActivation) through its public entries and its wizard, with
 ''' the maker's services answered by the stand-in through the proxy setting, as http_proxy does.
 ''' </summary>
 Public Class ProductActivationTests

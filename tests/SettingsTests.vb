@@ -1,7 +1,7 @@
 Imports ZenneNex
 
 ''' <summary>
-''' The configuration file (EWB_Config.xml) and the launch-at-login setting (004).
+''' The configuration file (EWB_Config.xml) and the launch-at-login setting (ZenneNex).
 ''' </summary>
 Public Class SettingsTests
     <SetUp>

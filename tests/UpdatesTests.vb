@@ -3,8 +3,8 @@ Imports Updates_Component
 Imports Updates_Component.UpdatesCommon
 
 ''' <summary>
-''' The update check, download and install (002), as the engine's timer and the updates wizard (009)
-''' run them, against the services stand-in.
+''' The update check, download and install (UpdatesComponent), as the engine's timer and the
+''' updates wizard (UpdatesWizard) run them, against the services stand-in.
 ''' </summary>
 Public Class UpdatesTests
     Private Services As ServicesStandIn

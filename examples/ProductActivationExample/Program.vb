@@ -1,4 +1,4 @@
-' An example caller of the ProductActivation library (006): it starts the activation check for
+' An example caller of the ProductActivation library: it starts the activation check for
 ' Enhanced Windows Backup, checks for updates and prints the licence. While the product is not
 ' activated, RegStart shows the library's registration wizard; Later makes it return False.
 Imports System.Threading

@@ -1,6 +1,6 @@
 ' Stand-in for the maker's SOAP web services, which can't be had here: CheckUpdates.asmx,
-' DownloadUpdate.asmx and AutoReg.asmx, as the proxies in 002 and 006 call them (SOAP 1.1,
-' document/literal, wrapped). It listens on 127.0.0.1 and answers both as the service host
+' DownloadUpdate.asmx and AutoReg.asmx, as the proxies in UpdatesComponent and ProductActivation
+' call them (SOAP 1.1, document/literal, wrapped). It listens on 127.0.0.1 and answers both as the service host
 ' itself (a service base URL such as http://127.0.0.1:8731) and as the HTTP proxy that http_proxy
 ' names, so the code's fixed hosts reach it unchanged.
 '   ServicesServer.exe <updates folder> [port]       (port 8731 when none is given)
