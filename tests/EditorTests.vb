@@ -50,7 +50,7 @@ Public Class EditorTests
         End Using
         Dim j As Job = Common.Curr.Jobs(1)
         Assert.That({j.Name, j.Frequency, j.TimeOfDay, j.Day, j.Keep_Type, j.Keep_Value}, [Is].EqualTo({"Weekly copy", "Daily", "07:30", "", "Files", "3"}))
-        Assert.That(j.Deletion_Policy, [Is].EqualTo(CInt(Common.DeletionPolicy.First)))
+        Assert.That(j.Deletion_Policy, [Is].EqualTo(CInt(Common.DeletionPolicy.DeleteOldest)))
         Assert.That(j.File_Index, [Is].EqualTo(1))
     End Sub
 

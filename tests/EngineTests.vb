@@ -208,17 +208,17 @@ Public Class EngineTests
 
     <Test>
     Public Sub RunJob_DeleteOldest_KeepsTheNewestByCountOrBySize()
-        Assert.That(Retained("Files", "3", Common.DeletionPolicy.First, 10, 10, 8, 6, 4, 2), [Is].EqualTo({6, 4, 2}))
+        Assert.That(Retained("Files", "3", Common.DeletionPolicy.DeleteOldest, 10, 10, 8, 6, 4, 2), [Is].EqualTo({6, 4, 2}))
         Directory_Clear()
         ' 1 MByte is 1,000,000 bytes: files are deleted while the total is at least that.
-        Assert.That(Retained("MBytes", "1", Common.DeletionPolicy.First, 300000, 10, 8, 6, 4, 2), [Is].EqualTo({6, 4, 2}))
+        Assert.That(Retained("MBytes", "1", Common.DeletionPolicy.DeleteOldest, 300000, 10, 8, 6, 4, 2), [Is].EqualTo({6, 4, 2}))
     End Sub
 
     <Test>
     Public Sub RunJob_LinearSpread_KeepsBackupsSpreadFromOldestToNewest()
-        Assert.That(Retained("Files", "3", Common.DeletionPolicy.Calibrated, 10, 10, 9, 8, 7, 0), [Is].EqualTo({10, 7, 0}))
+        Assert.That(Retained("Files", "3", Common.DeletionPolicy.LinearSpread, 10, 10, 9, 8, 7, 0), [Is].EqualTo({10, 7, 0}))
         Directory_Clear()
-        Assert.That(Retained("MBytes", "1", Common.DeletionPolicy.Calibrated, 300000, 10, 9, 8, 7, 0), [Is].EqualTo({10, 7, 0}))
+        Assert.That(Retained("MBytes", "1", Common.DeletionPolicy.LinearSpread, 300000, 10, 9, 8, 7, 0), [Is].EqualTo({10, 7, 0}))
     End Sub
 
     Private Sub Directory_Clear()

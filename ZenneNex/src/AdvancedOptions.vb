@@ -19,12 +19,12 @@ Public Class AdvancedOptions
     ''' </summary>
     Friend InitialRegStartup As Boolean
     Private Sub AdvancedOptions_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim NumAr As Integer
+        Dim SecondsWaited As Integer
         ' Waits up to 30 seconds, one second at a time, for a pending registry check before the
         ' startup state is read; this blocks the UI thread meanwhile.
-        Do While OptionsMod.RegAddCheckPending And NumAr < 30
+        Do While OptionsMod.RegAddCheckPending And SecondsWaited < 30
             Threading.Thread.Sleep(1000)
-            NumAr += 1
+            SecondsWaited += 1
         Loop
 
         NTbackup_Filepath.Text = Common.Curr.NTbackup_Filepath

@@ -11,8 +11,8 @@ Module Common
     ''' Job.Deletion_Policy holds the index into DeletionPolicies, so 0 ("no deletion") deletes nothing.
     ''' </summary>
     Friend Enum DeletionPolicy
-        First = 1
-        Calibrated = 2
+        DeleteOldest = 1
+        LinearSpread = 2
         Random
         LiveRandom
         PrelimRandom

@@ -96,18 +96,18 @@ Friend Module Engine
     Public Function TimeToGo(ByVal i As Integer) As Boolean
         'uses time of job
 
-        Dim Job_Index As Long
+        Dim Job_Minutes As Long
 
         ' TimeOfDay is read as hours from characters 1-2 and minutes from characters 4-5, so
         ' "14:30" gives 870 minutes after midnight.
-        Job_Index = CLng((Val(Left(Curr.Jobs(i).TimeOfDay, 2)) * 60 + Val(Mid(Curr.Jobs(i).TimeOfDay, 4, 2))))
+        Job_Minutes = CLng((Val(Left(Curr.Jobs(i).TimeOfDay, 2)) * 60 + Val(Mid(Curr.Jobs(i).TimeOfDay, 4, 2))))
 
-        Dim diff As Object = Now.Hour * 60 + Now.Minute - Job_Index
+        Dim diff As Object = Now.Hour * 60 + Now.Minute - Job_Minutes
 
         ' Due during a 6-hour window after the set time. For set times after 18:00 the window
         ' also runs past midnight. For example, a 22:00 job at 01:00 gives diff 60 - 1320 =
         ' -1260, which is below -1080.
-        If diff >= 0 And diff < 360 Or (Job_Index > (18 * 60) And diff < -18 * 60) Then
+        If diff >= 0 And diff < 360 Or (Job_Minutes > (18 * 60) And diff < -18 * 60) Then
             Return True
         End If
 
@@ -116,41 +116,41 @@ Friend Module Engine
 
     Public Function DayOfMonthMatch(ByVal i As Integer) As Boolean
         'returns true if today is the correct day of the month
-        Dim somebool As Boolean = False
+        Dim match As Boolean = False
         Dim jobdom As String = Curr.Jobs(i).Day
 
         Select Case jobdom
             Case "1st"
-                If Now.Day = 1 Then somebool = True
+                If Now.Day = 1 Then match = True
             Case "2nd"
-                If Now.Day = 2 Then somebool = True
+                If Now.Day = 2 Then match = True
             Case "3rd"
-                If Now.Day = 3 Then somebool = True
+                If Now.Day = 3 Then match = True
             Case "7th"
-                If Now.Day = 7 Then somebool = True
+                If Now.Day = 7 Then match = True
             Case "14th"
-                If Now.Day = 14 Then somebool = True
+                If Now.Day = 14 Then match = True
             Case "21st"
-                If Now.Day = 21 Then somebool = True
+                If Now.Day = 21 Then match = True
             Case "28th"
-                If Now.Day = 28 Then somebool = True
+                If Now.Day = 28 Then match = True
             Case "last"
                 If ((Now.Month = 2) And (Now.Year Mod 4 = 0)) Then
                     DaysInMonth(2) = 29
                 Else
                     DaysInMonth(2) = 28
                 End If
-                If Now.Day = DaysInMonth(Now.Month) Then somebool = True
+                If Now.Day = DaysInMonth(Now.Month) Then match = True
         End Select
 
-        Return somebool
+        Return match
 
     End Function
 
     Public Sub ChooseJob()
 
         'want not already run, correct day, correct time
-        Dim somebool As Boolean
+        Dim due As Boolean
         ' 999999 means no job found. The loop stops at the first due job, so the lowest index
         ' wins and at most one job starts per check.
         Dim one_to_go As Integer = 999999
@@ -164,31 +164,31 @@ Friend Module Engine
 
                 Select Case job_freq
                     Case "Every Minute"
-                        somebool = (MinutesSinceLastRan(i) >= 1)
+                        due = (MinutesSinceLastRan(i) >= 1)
                     Case "Hourly"
-                        somebool = (HoursSinceLastRan(i) >= 1)
+                        due = (HoursSinceLastRan(i) >= 1)
                     Case "Daily"
                         ' The 12-hour minimum stops a job that just ran from starting again
                         ' inside the same 6-hour TimeToGo window.
-                        somebool = (HoursSinceLastRan(i) >= 12 And TimeToGo(i))
+                        due = (HoursSinceLastRan(i) >= 12 And TimeToGo(i))
                     Case "Every 2 days"
-                        somebool = (HoursSinceLastRan(i) >= 24 And TimeToGo(i))
+                        due = (HoursSinceLastRan(i) >= 24 And TimeToGo(i))
                     Case "Weekdays"
-                        somebool = (HoursSinceLastRan(i) >= 12 And Now.DayOfWeek >= DayOfWeek.Monday And Now.DayOfWeek <= DayOfWeek.Friday And TimeToGo(i))
+                        due = (HoursSinceLastRan(i) >= 12 And Now.DayOfWeek >= DayOfWeek.Monday And Now.DayOfWeek <= DayOfWeek.Friday And TimeToGo(i))
                     Case "Weekly"
                         ' The index into DaysOfWeek is compared with the DayOfWeek value,
                         ' where Sunday is 0, so the list must be in that order. An unknown
                         ' name gives -1 and never matches, leaving only the 7-day fallback.
-                        somebool = (((DaysSinceLastRan(i) >= 1 And Now.DayOfWeek = Array.IndexOf(DaysOfWeek, Curr.Jobs(i).Day)) Or (DaysSinceLastRan(i) >= 7)) And TimeToGo(i))
+                        due = (((DaysSinceLastRan(i) >= 1 And Now.DayOfWeek = Array.IndexOf(DaysOfWeek, Curr.Jobs(i).Day)) Or (DaysSinceLastRan(i) >= 7)) And TimeToGo(i))
                     Case "Every 2 weeks"
-                        somebool = (((DaysSinceLastRan(i) >= 7 And Now.DayOfWeek = Array.IndexOf(DaysOfWeek, Curr.Jobs(i).Day)) Or (DaysSinceLastRan(i) >= 14)) And TimeToGo(i))
+                        due = (((DaysSinceLastRan(i) >= 7 And Now.DayOfWeek = Array.IndexOf(DaysOfWeek, Curr.Jobs(i).Day)) Or (DaysSinceLastRan(i) >= 14)) And TimeToGo(i))
                     Case "Monthly"
                         ' The 38-day fallback still runs the job when its day of the month was
                         ' missed. The 21-day minimum stops a second run in the same month.
-                        somebool = (((DaysSinceLastRan(i) >= 21 And DayOfMonthMatch(i)) Or (DaysSinceLastRan(i) >= 38)) And TimeToGo(i))
+                        due = (((DaysSinceLastRan(i) >= 21 And DayOfMonthMatch(i)) Or (DaysSinceLastRan(i) >= 38)) And TimeToGo(i))
                 End Select
 
-                If somebool Then
+                If due Then
                     one_to_go = i
                 End If
             End If
@@ -282,7 +282,7 @@ Friend Module Engine
                     'find oldest file
                     Dim OldestTime As Date
                     Dim NewestTime As Date
-                    Dim OldestTicks, DeltaTime As Long
+                    Dim FileSeconds, DeltaTime As Long
                     Dim OldestIndex, NewestIndex As Integer
 
                     OldestTime = CDate("1/1/2099")
@@ -317,13 +317,13 @@ Friend Module Engine
 
                     Select Case Curr.Jobs(jobi).Deletion_Policy
 
-                        Case DeletionPolicy.First
+                        Case DeletionPolicy.DeleteOldest
 
                             If OldestIndex < 999999 Then
                                 victim = OldestIndex
                             End If
 
-                        Case DeletionPolicy.Calibrated
+                        Case DeletionPolicy.LinearSpread
 
                             If Curr.Jobs(jobi).Keep_Type = "Files" Then
                                 NumToRetain = NumToKeep
@@ -336,29 +336,29 @@ Friend Module Engine
                             Dim retained(FIs.Length - 1) As Boolean
 
                             Dim ExpectedTime As Date
-                            Dim ExpectedTicks As Long
+                            Dim ExpectedSeconds As Long
                             Dim NearestIndex As Integer
-                            Dim NearestTicks As Long
-                            Dim DeltaTicks As Object
+                            Dim NearestDelta As Long
+                            Dim FileDelta As Object
 
                             ' For each target time, starting at the oldest file and stepping
                             ' DeltaT, mark the nearest unmarked surviving file as retained.
                             For ii As Integer = 0 To NumToRetain - 1
                                 ExpectedTime = CDate(FIs(OldestIndex).LastWriteTime)
-                                ExpectedTicks = ExpectedTime.Ticks \ TimeSpan.TicksPerSecond + ii * DeltaT
-                                NearestTicks = Long.MaxValue
+                                ExpectedSeconds = ExpectedTime.Ticks \ TimeSpan.TicksPerSecond + ii * DeltaT
+                                NearestDelta = Long.MaxValue
                                 NearestIndex = 999999
 
                                 For jjj As Integer = 0 To FIs.Length - 1
                                     If (Not deleted(jjj)) And (Not retained(jjj)) Then
 
                                         ExpectedTime = CDate(FIs(jjj).LastWriteTime)
-                                        OldestTicks = ExpectedTime.Ticks \ TimeSpan.TicksPerSecond
-                                        DeltaTicks = Math.Abs(OldestTicks - ExpectedTicks)
+                                        FileSeconds = ExpectedTime.Ticks \ TimeSpan.TicksPerSecond
+                                        FileDelta = Math.Abs(FileSeconds - ExpectedSeconds)
 
-                                        If (DeltaTicks < NearestTicks) Then
+                                        If (FileDelta < NearestDelta) Then
                                             NearestIndex = jjj
-                                            NearestTicks = DeltaTicks
+                                            NearestDelta = FileDelta
                                         End If
                                     End If
                                 Next
@@ -474,7 +474,7 @@ Friend Module Engine
 
         ' Elapsed ticks are wrapped in a Date so the "T" format shows them as a time of day. A
         ' run of 24 hours or more wraps around.
-        Dim TimeSpan As Date = New Date(Now.Ticks - Start_Time)
+        Dim Duration As Date = New Date(Now.Ticks - Start_Time)
 
         Dim FileLen As Long = 0
         FI = New IO.FileInfo(Dest)
@@ -486,7 +486,7 @@ Friend Module Engine
             Dim this_message As String = "Backup failed, output file is empty"
             AddStatusMessage(this_message, False)
         Else
-            Dim this_message As String = "Backup completed ok, output file is " & FileLen & " bytes long. Backup took " & TimeSpan.ToString("T")
+            Dim this_message As String = "Backup completed ok, output file is " & FileLen & " bytes long. Backup took " & Duration.ToString("T")
             AddStatusMessage(this_message, False)
 
             AppCyclesCompleted += 1

@@ -25,11 +25,11 @@ Module MainGlobal
             txt += FatalErrIntro + vbCrLf + vbCrLf
             txt += ex.Message + vbCrLf + vbCrLf
             txt += ex.StackTrace + vbCrLf + vbCrLf
-            Dim eris As Assembly = Assembly.GetEntryAssembly
+            Dim entryAssembly As Assembly = Assembly.GetEntryAssembly
             Dim errBox As OurMessageBox.ErrorTextBox
             ' The location tag and thread name show which handler caught the error and on which
             ' thread.
-            txt = txt + eris.FullName + " :: " + loc + " :: " + Thread.CurrentThread.Name
+            txt = txt + entryAssembly.FullName + " :: " + loc + " :: " + Thread.CurrentThread.Name
             errBox = New OurMessageBox.ErrorTextBox(txt)
             errBox.ShowDialog()
         End If

@@ -96,7 +96,7 @@ Public Class Settings
     End Sub
 End Class
 
-Module Settings1
+Module SettingsFile
 
     Public Sub Load_Job(ByVal xmljob As Xml.XmlNode, ByRef J As Job)
         ' Name is the only field read outside a Try. A job without it throws to Load_XML, which
