@@ -42,7 +42,7 @@ Public Module Logging
         End If
 
         Try
-            Dim LogFile As Object = New System.IO.StreamWriter(LogFilePath, True)
+            Dim LogFile As New System.IO.StreamWriter(LogFilePath, True)
             LogFile.WriteLine(ss & s)
             LogFile.Close()
         Catch

@@ -19,10 +19,10 @@ Public Module Updates
             AddStatusMessage("Checking for updates")
             Dim a As System.Reflection.Assembly
             a = System.Reflection.Assembly.GetExecutingAssembly
-            Dim Vd As Object
-            Vd = a.GetName.Version.ToString
+            Dim AssemblyVersion As String
+            AssemblyVersion = a.GetName.Version.ToString
             Dim U() As Product_Activation.CheckUpdates_Live.UpdateItem
-            result = CheckUpdates.CheckUpdates(Product_ID, Product_tag, ProdSerialNumberB, AppVersionString, CType(Vd, String), System.Environment.OSVersion.Version.ToString & " " & OSname & OSedition, OS_SP_Level, Now, CheckUpdatesAuto, U)
+            result = CheckUpdates.CheckUpdates(Product_ID, Product_tag, ProdSerialNumberB, AppVersionString, AssemblyVersion, System.Environment.OSVersion.Version.ToString & " " & OSname & OSedition, OS_SP_Level, Now, CheckUpdatesAuto, U)
             If result.StartsWith("Ok") = False Then
                 ' Problem
                 AddStatusMessage("Check for updates unusual reply: " & result)

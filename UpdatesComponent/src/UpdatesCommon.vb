@@ -40,7 +40,7 @@ Public Module UpdatesCommon
         Dim result As String
         Try
             Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
-            Dim asmversion As Object = asm.GetName.Version.ToString
+            Dim asmversion As String = asm.GetName.Version.ToString
             result = ws.CheckUpdates(Product_ID, Product_tag, ProdSerialNumberB, AppVersion, asmversion, _
                      Environment.OSVersion.Version.ToString & " " & OSname & OSedition, OS_SP_Level, _
                      Now, CheckUpdatesAuto, ups, _AppCyclesCompleted)
@@ -63,13 +63,13 @@ Public Module UpdatesCommon
                 ReadRegUpdatesList(Id, St)
                 If Not Id Is Nothing Then
                     Dim ui As CheckUpdates.UpdateItem
-                    Dim x As Object
+                    Dim x As Integer
                     For Each ui In ups
                         x = Array.IndexOf(Id, ui.Version_ID)
                         If x = -1 Then
                             ui.OldStatus = UpdateStatusCode.u00_new
                         Else
-                            ui.OldStatus = St(CType(x, Integer))
+                            ui.OldStatus = St(x)
                         End If
                         ' A status that no later step moves is kept as it is stored.
                         ui.NewStatus = ui.OldStatus
@@ -140,18 +140,15 @@ Public Module UpdatesCommon
 
     Public Function DownloadOneUpdate(ByRef ui As CheckUpdates.UpdateItem, ByRef filepath As String, ByRef Cancelled As Boolean) As String
         Dim s As String = System.IO.Path.GetTempFileName
-        Dim DirPart As Object = SafeSubstring(s, 
+        Dim DirPart As String = SafeSubstring(s, 
                                     0, 
                                     s.LastIndexOf("\") + 1)
-        Dim FilePart As Object = SafeSubstring(s, 
-                                    s.LastIndexOf("\") + 1, 
-                                    -1)
         Dim outfs As System.IO.Stream = System.IO.File.Open(s, IO.FileMode.Create, IO.FileAccess.ReadWrite)
 
         StartTime = Now
 
         'Start REALLY SIMPLE version
-        Dim amtdone As Object = 0
+        Dim amtdone As Long = 0
         Dim bytesreq As Long
         Dim bytesrec As Long
         DwnNext = 0
@@ -232,7 +229,7 @@ Public Module UpdatesCommon
             Dim outfi As New FileInfo(s)
             outfi.MoveTo(p)
         Catch ex As Exception
-            Dim msg As Object = "Error finalising downloaded update file. "
+            Dim msg As String = "Error finalising downloaded update file. "
             Logging.AddStatusMessage(msg & ex.Message, False)
             Return msg
         End Try
@@ -328,7 +325,7 @@ Public Module UpdatesCommon
             proc.WaitForExit()
             r = proc.ExitCode
         Catch ex As Exception
-            Dim msg As Object = "Error whilst running update. "
+            Dim msg As String = "Error whilst running update. "
             Logging.AddStatusMessage(msg & ex.Message, False)
             Return msg
         End Try
@@ -385,7 +382,7 @@ Public Module UpdatesCommon
         Dim k1 As RegistryKey
         Dim k2 As RegistryKey
         Dim k4 As RegistryKey
-        Dim k5 As Object
+        Dim k5 As RegistryKey
         Try
             k1 = Registry.LocalMachine
             k2 = k1.OpenSubKey("SOFTWARE")

@@ -93,7 +93,7 @@ Public Class UpdatesWizardClass
                 Dim r As DialogResult
                 Msg2 = Msg + ControlChars.NewLine + ControlChars.NewLine + ui.Description
                 Dim mbp As New PlainMsgBox("Software Updates", Msg2, "Not now", "Decline", "Download and Install")
-                r = CType(mbp.ShowDialog(), DialogResult)
+                r = mbp.ShowDialog()
                 ' Any other result records nothing and does not count as an install.
                 Select Case r
                     Case DialogResult.OK

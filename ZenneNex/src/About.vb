@@ -23,7 +23,7 @@ Public Class About
         Dim thisAssembly As [Assembly] = [Assembly].GetEntryAssembly()
 
         Dim cS As String
-        Dim Ver As Object = thisAssembly.GetName.Version.ToString
+        Dim Ver As String = thisAssembly.GetName.Version.ToString
 
         ' The designer text holds literal "\r" markers, which become real line breaks here before
         ' the version, serial number and licence are appended.

@@ -10,7 +10,7 @@ Module CommonToAll
 
         If str Is Nothing Then Return ""
 
-        Dim StrLen As Object = str.Length
+        Dim StrLen As Integer = str.Length
         If first >= StrLen Then Return ""
         If len < 0 OrElse first + len > StrLen Then len = StrLen - first
         Return str.Substring(first, len)

@@ -102,7 +102,7 @@ Friend Module Engine
         ' "14:30" gives 870 minutes after midnight.
         Job_Minutes = CLng((Val(Left(Curr.Jobs(i).TimeOfDay, 2)) * 60 + Val(Mid(Curr.Jobs(i).TimeOfDay, 4, 2))))
 
-        Dim diff As Object = Now.Hour * 60 + Now.Minute - Job_Minutes
+        Dim diff As Long = Now.Hour * 60 + Now.Minute - Job_Minutes
 
         ' Due during a 6-hour window after the set time. For set times after 18:00 the window
         ' also runs past midnight. For example, a 22:00 job at 01:00 gives diff 60 - 1320 =
@@ -207,7 +207,7 @@ Friend Module Engine
 
         'check for enough room
 
-        Dim SelectionsFilepath, DestDir, DestFilename As Object
+        Dim SelectionsFilepath, DestDir, DestFilename As String
 
         Dim FI As IO.FileInfo
         Dim FIdir As IO.DirectoryInfo
@@ -226,23 +226,23 @@ Friend Module Engine
 
         ' Dest and Params are module fields read by DoNTbackupThread. Backup_Running keeps
         ' another job from overwriting them while that thread runs.
-        Dest = CStr(DestDir & "\" & DestFilename)
+        Dest = DestDir & "\" & DestFilename
 
         'make backup file
 
-        Params = CStr("backup " & """@" & SelectionsFilepath & _
+        Params = "backup " & """@" & SelectionsFilepath & _
          """ /d ""Enhanced Windows Backup job " & Curr.Jobs(jobi).Name & _
          """ /v:no /r:no /rs:no /hc:off /m normal /j """ & Curr.Jobs(jobi).Name & _
-         """ /l:s /f """ & Dest & """")
+         """ /l:s /f """ & Dest & """"
 
         FileCount = 0
         TotalBytes = 0
 
-        If IO.Directory.Exists(CStr(DestDir)) Then
+        If IO.Directory.Exists(DestDir) Then
 
             'try deleting files
             'read directory
-            FIdir = New IO.DirectoryInfo(CStr(DestDir))
+            FIdir = New IO.DirectoryInfo(DestDir)
             FIs = FIdir.GetFiles()
 
             For Each FI In FIs
@@ -339,12 +339,12 @@ Friend Module Engine
                             Dim ExpectedSeconds As Long
                             Dim NearestIndex As Integer
                             Dim NearestDelta As Long
-                            Dim FileDelta As Object
+                            Dim FileDelta As Long
 
                             ' For each target time, starting at the oldest file and stepping
                             ' DeltaT, mark the nearest unmarked surviving file as retained.
                             For ii As Integer = 0 To NumToRetain - 1
-                                ExpectedTime = CDate(FIs(OldestIndex).LastWriteTime)
+                                ExpectedTime = FIs(OldestIndex).LastWriteTime
                                 ExpectedSeconds = ExpectedTime.Ticks \ TimeSpan.TicksPerSecond + ii * DeltaT
                                 NearestDelta = Long.MaxValue
                                 NearestIndex = 999999
@@ -352,7 +352,7 @@ Friend Module Engine
                                 For jjj As Integer = 0 To FIs.Length - 1
                                     If (Not deleted(jjj)) And (Not retained(jjj)) Then
 
-                                        ExpectedTime = CDate(FIs(jjj).LastWriteTime)
+                                        ExpectedTime = FIs(jjj).LastWriteTime
                                         FileSeconds = ExpectedTime.Ticks \ TimeSpan.TicksPerSecond
                                         FileDelta = Math.Abs(FileSeconds - ExpectedSeconds)
 
@@ -408,7 +408,7 @@ Friend Module Engine
 
         Else
             'create dest dir and proceed as normal
-            IO.Directory.CreateDirectory(CStr(DestDir))
+            IO.Directory.CreateDirectory(DestDir)
             FileCount = 0
             TotalBytes = 0
         End If
@@ -424,15 +424,15 @@ Friend Module Engine
             mf.Fill_Form()
         End If
 
-        Dim FI2 As IO.FileInfo = New IO.FileInfo(CStr(SelectionsFilepath))
+        Dim FI2 As IO.FileInfo = New IO.FileInfo(SelectionsFilepath)
 
         If Not FI2.Exists Then
-            this_message = CStr("backup selections file could not be found at " & SelectionsFilepath)
+            this_message = "backup selections file could not be found at " & SelectionsFilepath
             AddStatusMessage(this_message, False)
             Exit Sub
         End If
 
-        this_message = CStr("Output file will be called " & DestFilename)
+        this_message = "Output file will be called " & DestFilename
         AddStatusMessage(this_message, False)
 
         'run the backup

@@ -230,7 +230,7 @@ Public Class JobEditor
 
 
     Private Sub SaveButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveButton.Click
-        Dim Result As Object = SaveJob()
+        Dim Result As DialogResult = SaveJob()
         Select Case Result
             Case DialogResult.No
                 Exit Sub
@@ -259,7 +259,7 @@ Public Class JobEditor
         DeletionPolicyBoxEnable()
     End Sub
     Private Sub MyHelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyHelpButton.Click
-        Help.ShowHelp(Me, Application.StartupPath + "\ZenneNex.chm", HelpNavigator.KeywordIndex, CObj("Job Editor"))
+        Help.ShowHelp(Me, Application.StartupPath + "\ZenneNex.chm", HelpNavigator.KeywordIndex, "Job Editor")
     End Sub
 
     Private Sub JobEditor_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated

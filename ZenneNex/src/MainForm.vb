@@ -338,7 +338,7 @@ Public Class MainForm
     ''' </summary>
     Private Delegate Sub FillFormDelegType()
     Public Sub Fill_Form()
-        Dim i As Object
+        Dim i As Integer
         ' Fill_Form may be called off the UI thread. BeginInvoke queues the refill and returns
         ' without waiting for it.
         If Me.InvokeRequired Then

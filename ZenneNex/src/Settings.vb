@@ -48,7 +48,7 @@ Public Class Settings
     ''' Returns a boxed Boolean. Both Jobs being Nothing counts as equal.
     ''' </summary>
     Public Function CompareTo(ByRef b As Settings)
-        Dim Result As Object = False
+        Dim Result As Boolean = False
         If Me.Destination_Folder = b.Destination_Folder AndAlso _
             Me.NTbackup_Filepath = b.NTbackup_Filepath AndAlso _
             Me.NTbackup_Window = b.NTbackup_Window AndAlso _
@@ -88,8 +88,7 @@ Public Class Settings
 
         Me.Destination_Folder = "C:\Temp\"
         ' The system folder path has no trailing backslash, so one is added before the file name.
-        Dim x As Object = Environment.GetFolderPath(Environment.SpecialFolder.System)
-        Me.NTbackup_Filepath = x & "\ntbackup.exe"
+        Me.NTbackup_Filepath = Environment.GetFolderPath(Environment.SpecialFolder.System) & "\ntbackup.exe"
         Me.NTbackup_Window = 1
         Me.Jobs = Nothing
 
@@ -219,7 +218,7 @@ Module SettingsFile
             ' it would overwrite the stored jobs at the next save.
             If IO.File.Exists(F) Then Throw New Exception("The configuration file " & F & " could not be read. " & ex.Message, ex)
             If Not RegistrationGlobals.FirstRunNewVersion Then
-                Dim m As Object = "The configuration file could not be found." & vbCrLf & vbCrLf & "If this is the first time that you have used Enhanced Windows Backup, then don't worry, click Continue. The configuration that you create will be saved automatically and you will not see this message again."
+                Dim m As String = "The configuration file could not be found." & vbCrLf & vbCrLf & "If this is the first time that you have used Enhanced Windows Backup, then don't worry, click Continue. The configuration that you create will be saved automatically and you will not see this message again."
                 Dim box As New OurMessageBox.PlainMsgBox("Warning", m, "Continue", "Exit")
                 ' Any result above DialogResult.OK throws out of Load_XML. Continue falls through
                 ' to the defaults.
