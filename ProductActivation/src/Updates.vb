@@ -274,7 +274,7 @@ CloseRegList:
             AppData = SS.CreateSubKey(Product_tag)
 
             ' Write data to subkey:
-            AppData.SetValue("UpdatesChecked", D.Ticks \ 10000000)
+            AppData.SetValue("UpdatesChecked", D.Ticks \ TimeSpan.TicksPerSecond)
 
             AppData.Close()
             SS.Close()

@@ -64,7 +64,7 @@ Public Module AutoUpdates
                 If ui.NewStatus <> ui.OldStatus Then
                     WriteRegUpdate(ui.Version_ID, ui.NewStatus)
                 End If
-                If ui.NewStatus >= 4 And ui.NewStatus <= 6 Then
+                If ui.NewStatus >= UpdateStatusCode.u04_first_attempt And ui.NewStatus <= UpdateStatusCode.u06_retry3 Then
                     Dim filepath As String
                     Dim result As String
                     result = DownloadOneUpdate(ui, filepath, False)

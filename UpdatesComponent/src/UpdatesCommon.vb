@@ -187,7 +187,7 @@ Public Module UpdatesCommon
             If bytesreq = 0 Then Exit While
 
             Dim i As Integer = CType(PendBufQ.Dequeue, Integer)
-            While BufferState(i) < 2
+            While BufferState(i) < BufferStates.Filled
                 System.Threading.Thread.Sleep(10)
             End While
 

@@ -68,9 +68,9 @@ Public Class DownloadProgress
         End If
         ' Rates refresh at most once a second (10,000,000 ticks), from the third call on;
         ' 2,000,000 bytes after 9 s gives 200,000/Sec.
-        If count > 2 And Now.Ticks - TimeLastUpdatedRates.Ticks >= 10000000 Then
+        If count > 2 And Now.Ticks - TimeLastUpdatedRates.Ticks >= TimeSpan.TicksPerSecond Then
             TimeLastUpdatedRates = Now
-            Dim TimeTakenSecs As Integer = CInt(Now.Ticks \ 10000000 - Started.Ticks \ 10000000)
+            Dim TimeTakenSecs As Integer = CInt(Now.Ticks \ TimeSpan.TicksPerSecond - Started.Ticks \ TimeSpan.TicksPerSecond)
             Dim BytesLeft As Long = TotalBytes - DownloadedBytes
             Dim CurrentBytesPerSec As Integer = CInt(DownloadedBytes \ (TimeTakenSecs + 1))
             If CurrentBytesPerSec > 0 Then ProgressLabel2.Text = "Estimated time left  " + TimeStr(BytesLeft \ CurrentBytesPerSec)

@@ -74,7 +74,8 @@ Public Class UpdatesWizardClass
         For Each ui As CheckUpdates.UpdateItem In UpdateItems
             ' Statuses 0, 4, 5, 6 and 8 are offered. Installing moves 0 or 8 to 4, otherwise up by
             ' one, so 6 becomes 7, which is not offered again; declined (1) never is.
-            acceptedstati = New Integer() {0, 4, 5, 6, 8}
+            acceptedstati = New Integer() {UpdateStatusCode.u00_new, UpdateStatusCode.u04_first_attempt, UpdateStatusCode.u05_retry2, _
+                                           UpdateStatusCode.u06_retry3, UpdateStatusCode.u08_previously_postponed}
             If Not (ui.S1 And ui.M1) And (Array.IndexOf(Of Integer)(acceptedstati, ui.OldStatus) <> -1) Then
                 UpdateCount += 1
                 Dim Msg As String
@@ -87,7 +88,7 @@ Public Class UpdatesWizardClass
                      "which you are not. Therefore this update will be postponed for now. To install the update, run Updates again when logged in as an administrator"
                     Dim mb As New PlainMsgBox("Software Updates", Msg, "Ok")
                     mb.ShowDialog()
-                    ui.NewStatus = 8
+                    ui.NewStatus = UpdateStatusCode.u08_previously_postponed
                     Continue For
                 End If
                 Dim r As DialogResult
@@ -97,18 +98,18 @@ Public Class UpdatesWizardClass
                 ' Any other result records nothing and does not count as an install.
                 Select Case r
                     Case DialogResult.OK
-                        ui.NewStatus = 8
+                        ui.NewStatus = UpdateStatusCode.u08_previously_postponed
                         AddStatusMessage("Update " + CStr(ui.Version_ID) + " postponed", False)
                         Continue For
                     Case DialogResult.Cancel
-                        ui.NewStatus = 1
+                        ui.NewStatus = UpdateStatusCode.u01_rejected
                         AddStatusMessage("Update " + CStr(ui.Version_ID) + " declined", False)
                         Continue For
                     Case DialogResult.Abort
                         InstallCount += 1
                         Select Case ui.OldStatus
-                            Case 0, 8
-                                ui.NewStatus = 4
+                            Case UpdateStatusCode.u00_new, UpdateStatusCode.u08_previously_postponed
+                                ui.NewStatus = UpdateStatusCode.u04_first_attempt
                             Case Else
                                 ui.NewStatus = ui.OldStatus + 1
                         End Select
@@ -130,8 +131,8 @@ Public Class UpdatesWizardClass
                     If ui.OldStatus <> ui.NewStatus Then
                         WriteRegUpdate(ui.Version_ID, CByte(ui.NewStatus))
                     End If
-                    If ui.NewStatus >= 4 And _
-                     ui.NewStatus <= 7 Then
+                    If ui.NewStatus >= UpdateStatusCode.u04_first_attempt And _
+                     ui.NewStatus <= UpdateStatusCode.u07_failed_after_3_tries Then
                         Dim StatusMsg As String = "Downloading Update " + CStr(ui.Version_ID)
                         AddStatusMessage(StatusMsg, False)
                         DownloadProgressBytes = 0

@@ -376,9 +376,9 @@ Public Class MainForm
             ' outside it opens a gap between them.
             LogMutex.WaitOne()
             'Display log entries and add the handler.
-            If LogBufN = 200 Then idx = LogBufIn - 1 Else idx = 200
+            If LogBufN = LogBufSize Then idx = LogBufIn - 1 Else idx = LogBufSize
             For n = 0 To LogBufN - 1
-                If idx >= 199 Then idx = 0 Else idx += 1
+                If idx >= LogBufSize - 1 Then idx = 0 Else idx += 1
                 ' Each entry is inserted at the top, so the last one read ends up first. This
                 ' matches ShowStatusMessage.
                 ListBox1.Items.Insert(0, LogBuffer(idx))

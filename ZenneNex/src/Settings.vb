@@ -128,7 +128,7 @@ Module SettingsFile
                 J.Last_Run = CType(x, Date)
 
             Else
-                J.Last_Run = New Date(CType(x, Long) * 10000000L)
+                J.Last_Run = New Date(CType(x, Long) * TimeSpan.TicksPerSecond)
 
             End If
 
@@ -310,7 +310,7 @@ Module SettingsFile
                 ' Stored as whole seconds: Ticks \ 10,000,000, so 25,000,000 ticks (2.5 s) is
                 ' written as 2. The sub-second part is lost, and Load_Job multiplies the value
                 ' back.
-                xmlMain.InnerText = Curr.Jobs(i).Last_Run.Ticks \ 10000000L
+                xmlMain.InnerText = Curr.Jobs(i).Last_Run.Ticks \ TimeSpan.TicksPerSecond
                 xn.AppendChild(xmlMain)
                 If Curr.Jobs(i).Keep_Type <> "" Then
                     xmlMain = xmlDoc.CreateElement("Keep_Type")
