@@ -6,7 +6,7 @@ Imports Microsoft.Win32
 
 
 Public Module Updates
-    Friend h() As Integer
+    Friend UpdateIDs() As Integer
     Friend UpdateStatus() As Byte
     Friend UpdatesThread As Threading.Thread
     Friend CheckUpdatesAuto As Boolean
@@ -70,7 +70,7 @@ Public Module Updates
             Dim i As Integer
             For i = 0 To U.Length - 1
                 Dim ind = -1 ' <- Update not in list
-                If h IsNot Nothing Then ind = System.Array.IndexOf(h, U(i).Version_ID)
+                If UpdateIDs IsNot Nothing Then ind = System.Array.IndexOf(UpdateIDs, U(i).Version_ID)
                 Dim UpStat
                 If ind = -1 Then
                     UpStat = 4
@@ -190,9 +190,9 @@ Public Module Updates
         ' This BSaves even more regkey reading time as it separates open,close,etc from reading name.
         ' Open Registry 
         Dim RegKey As Microsoft.Win32.RegistryKey
-        Dim LM As RegistryKey
-        Dim SS As Microsoft.Win32.RegistryKey
-        Dim UP As Microsoft.Win32.RegistryKey
+        Dim SoftwareKey As RegistryKey
+        Dim VendorKey As Microsoft.Win32.RegistryKey
+        Dim UpdatesKey As Microsoft.Win32.RegistryKey
         Dim UpdatesNames() As String
         Try
             ' You must get the Local_machine object or else you wont see the '
@@ -202,83 +202,83 @@ Public Module Updates
             ' SOFTWARE\\Microsoft\\...
             ' Getting the LM This has ALL HKEY_LOCAL_MACHINE Registry Keys.
             RegKey = Registry.LocalMachine
-            LM = RegKey.OpenSubKey("SOFTWARE")
-            SS = LM.OpenSubKey("DorvaDex")
-            UP = SS.OpenSubKey("Updates")
+            SoftwareKey = RegKey.OpenSubKey("SOFTWARE")
+            VendorKey = SoftwareKey.OpenSubKey("DorvaDex")
+            UpdatesKey = VendorKey.OpenSubKey("Updates")
 
-            UpdatesNames = UP.GetValueNames
+            UpdatesNames = UpdatesKey.GetValueNames
             If UpdatesNames.Length = 0 Then
                 GoTo CloseRegList
             End If
 
-            ReDim h(UpdatesNames.Length - 1)
+            ReDim UpdateIDs(UpdatesNames.Length - 1)
             Dim i As Integer
             For i = 0 To UpdatesNames.Length - 1
-                h(i) = CInt(UpdatesNames(i))
+                UpdateIDs(i) = CInt(UpdatesNames(i))
             Next
         Catch
-            If UP IsNot Nothing Then UP.Close()
-            If SS IsNot Nothing Then SS.Close()
-            If LM IsNot Nothing Then LM.Close()
+            If UpdatesKey IsNot Nothing Then UpdatesKey.Close()
+            If VendorKey IsNot Nothing Then VendorKey.Close()
+            If SoftwareKey IsNot Nothing Then SoftwareKey.Close()
             Return False
         End Try
 
         ' Use rather than Registry.GetKeyValue because it slows it down another 6ms:
 
-        ReDim UpdateStatus(h.Length - 1)
-        For i As Integer = 0 To h.Length - 1
-            UpdateStatus(i) = CByte(Val(UP.GetValue(CStr(h(i)))))
+        ReDim UpdateStatus(UpdateIDs.Length - 1)
+        For i As Integer = 0 To UpdateIDs.Length - 1
+            UpdateStatus(i) = CByte(Val(UpdatesKey.GetValue(CStr(UpdateIDs(i)))))
         Next
 
 CloseRegList:
-        UP.Close()
-        SS.Close()
-        LM.Close()
+        UpdatesKey.Close()
+        VendorKey.Close()
+        SoftwareKey.Close()
         RegKey.Close()
         Return True ' Mini-Success
     End Function
     Private Sub WriteRegUpdate(ByVal id As Integer, ByVal Status As Byte)
         Dim RegKey As Microsoft.Win32.RegistryKey
-        Dim lm As Microsoft.Win32.RegistryKey
-        Dim SS As Microsoft.Win32.RegistryKey
-        Dim Date1 As Microsoft.Win32.RegistryKey
+        Dim SoftwareKey As Microsoft.Win32.RegistryKey
+        Dim VendorKey As Microsoft.Win32.RegistryKey
+        Dim UpdatesKey As Microsoft.Win32.RegistryKey
 
         ' Create subkey DorvaDex
         ' Create subkey of DorvaDex for the updates.
         RegKey = Registry.LocalMachine
-        lm = RegKey.OpenSubKey("SOFTWARE", True)
-        SS = lm.CreateSubKey("DorvaDex")
-        Date1 = SS.CreateSubKey("Updates")
+        SoftwareKey = RegKey.OpenSubKey("SOFTWARE", True)
+        VendorKey = SoftwareKey.CreateSubKey("DorvaDex")
+        UpdatesKey = VendorKey.CreateSubKey("Updates")
 
         ' Write data to subkey:
-        Date1.SetValue(CStr(id), Status)
+        UpdatesKey.SetValue(CStr(id), Status)
 
-        Date1.Close()
-        SS.Close()
-        lm.Close()
+        UpdatesKey.Close()
+        VendorKey.Close()
+        SoftwareKey.Close()
         RegKey.Close()
     End Sub
     Private Sub WriteRegistryUpdatesChecked(ByVal D As Date)
         UpdatesChecked = D
         Try
             Dim RegKey As Microsoft.Win32.RegistryKey
-            Dim lm As Microsoft.Win32.RegistryKey
-            Dim SS As Microsoft.Win32.RegistryKey
-            Dim AppData As Microsoft.Win32.RegistryKey
+            Dim SoftwareKey As Microsoft.Win32.RegistryKey
+            Dim VendorKey As Microsoft.Win32.RegistryKey
+            Dim ProductKey As Microsoft.Win32.RegistryKey
 
             ' Create subkey DorvaDex
             ' Create subkey of DorvaDex for this product.
             RegKey = Registry.LocalMachine
-            lm = RegKey.OpenSubKey("SOFTWARE", True)
-            SS = lm.CreateSubKey("DorvaDex")
-            AppData = SS.CreateSubKey(Product_tag)
+            SoftwareKey = RegKey.OpenSubKey("SOFTWARE", True)
+            VendorKey = SoftwareKey.CreateSubKey("DorvaDex")
+            ProductKey = VendorKey.CreateSubKey(Product_tag)
 
             ' Write data to subkey:
-            AppData.SetValue("UpdatesChecked", D.Ticks \ TimeSpan.TicksPerSecond)
+            ProductKey.SetValue("UpdatesChecked", D.Ticks \ TimeSpan.TicksPerSecond)
 
-            AppData.Close()
-            SS.Close()
-            lm.Close()
+            ProductKey.Close()
+            VendorKey.Close()
+            SoftwareKey.Close()
             RegKey.Close()
         Catch ex As Exception
             MessageBox.Show("Error writing to registry", "DorvaDex Updates", MessageBoxButtons.OK, MessageBoxIcon.Hand)
@@ -286,7 +286,7 @@ CloseRegList:
         End Try
     End Sub
     Public Sub Check_Updates(ByVal AutoCheck As Boolean)
-        Dim ms As Long = TimeSpan.FromDays(21).Ticks
+        Dim Interval As Long = TimeSpan.FromDays(21).Ticks
 
         ' If already checking - don't start again:
         If UpdatesThread IsNot Nothing AndAlso UpdatesThread.IsAlive Then
@@ -294,10 +294,10 @@ CloseRegList:
             Exit Sub
         End If
 
-        Dim A = Not AutoCheck
-        Dim B = ((Now.Ticks - UpdatesChecked.Ticks) > ms)
-        Dim U = A Or (B And ((Now.Ticks - OriginalInstallDate.Ticks) > ms))
-        If U Then
+        Dim Manual = Not AutoCheck
+        Dim Overdue = ((Now.Ticks - UpdatesChecked.Ticks) > Interval)
+        Dim CheckNow = Manual Or (Overdue And ((Now.Ticks - OriginalInstallDate.Ticks) > Interval))
+        If CheckNow Then
             WriteRegistryUpdatesChecked(Now)
             CheckUpdatesAuto = AutoCheck
             UpdatesThread = New System.Threading.Thread(AddressOf DoCheckUpdates)

@@ -50,14 +50,14 @@ Public Module UpdatesCommon
         End Try
 
         If result.StartsWith("Ok") Then
-            Dim CheckID As Integer
+            Dim OfferedCount As Integer
             If ups Is Nothing Then
-                CheckID = 0
+                OfferedCount = 0
             Else
-                CheckID = ups.Length
+                OfferedCount = ups.Length
             End If
             WriteRegistryUpdatesChecked(Now)
-            If CheckID > 0 Then
+            If OfferedCount > 0 Then
                 Dim Id() As Integer
                 Dim St() As Byte
                 ReadRegUpdatesList(Id, St)
@@ -366,44 +366,36 @@ Public Module UpdatesCommon
 
 
     Public Sub WriteRegUpdate(ByVal id As Integer, ByVal Status As Byte)
-        Dim k1 As RegistryKey = Registry.LocalMachine
-        Dim k2 As RegistryKey = k1.OpenSubKey("SOFTWARE", True)
-        Dim k4 As RegistryKey = k2.CreateSubKey("DorvaDex")
-        Dim k5 As RegistryKey = k4.CreateSubKey("Updates")
-        k5.SetValue(id, Status)
-        k5.Close()
-        k4.Close()
-        k2.Close()
-        k1.Close()
+        Dim lm As RegistryKey = Registry.LocalMachine
+        Dim software As RegistryKey = lm.OpenSubKey("SOFTWARE", True)
+        Dim vendor As RegistryKey = software.CreateSubKey("DorvaDex")
+        Dim updates As RegistryKey = vendor.CreateSubKey("Updates")
+        updates.SetValue(id, Status)
+        updates.Close()
+        vendor.Close()
+        software.Close()
+        lm.Close()
     End Sub
 
 
     Friend Sub ReadUpdatesTimeRegValues()
-        Dim k1 As RegistryKey
-        Dim k2 As RegistryKey
-        Dim k4 As RegistryKey
-        Dim k5 As RegistryKey
+        Dim lm As RegistryKey
+        Dim software As RegistryKey
+        Dim vendor As RegistryKey
+        Dim product As RegistryKey
         Try
-            k1 = Registry.LocalMachine
-            k2 = k1.OpenSubKey("SOFTWARE")
-            k4 = k2.OpenSubKey("DorvaDex")
-            k5 = k4.OpenSubKey(Product_tag)
+            lm = Registry.LocalMachine
+            software = lm.OpenSubKey("SOFTWARE")
+            vendor = software.OpenSubKey("DorvaDex")
+            product = vendor.OpenSubKey(Product_tag)
         Catch
         End Try
-        If Not k5 Is Nothing Then
+        If Not product Is Nothing Then
             Dim s As String
 
-            Dim savechars() As Char
-            ReDim savechars(0)
-            savechars(0) = ":"c
-            ReDim Preserve savechars(1)
-            savechars(1) = "/"c
-            ReDim Preserve savechars(2)
-            savechars(2) = "."c
-
             Try
-                s = CStr(k5.GetValue("UpdatesChecked"))
-                If s.IndexOfAny(savechars) <> -1 Then
+                s = CStr(product.GetValue("UpdatesChecked"))
+                If s.IndexOfAny(DateSeparatorChars) <> -1 Then
                     UpdatesChecked = UpdatesChecked
                 Else
                     UpdatesChecked = New DateTime(CLng(s))
@@ -413,34 +405,34 @@ Public Module UpdatesCommon
             End Try
 
             Try
-                s = CStr(k5.GetValue("NextUpdatesCheck"))
+                s = CStr(product.GetValue("NextUpdatesCheck"))
                 NextUpdatesCheck = New DateTime(CLng(s))
             Catch ex As Exception
                 NextUpdatesCheck = New DateTime(0)
             End Try
 
-            k5.Close()
-            k4.Close()
-            k2.Close()
-            k1.Close()
+            product.Close()
+            vendor.Close()
+            software.Close()
+            lm.Close()
         Else
-            If Not k4 Is Nothing Then k4.Close()
-            If Not k2 Is Nothing Then k2.Close()
+            If Not vendor Is Nothing Then vendor.Close()
+            If Not software Is Nothing Then software.Close()
         End If
     End Sub
 
 
     Private Function ReadRegUpdatesList(ByRef Index() As Integer, ByRef Status() As Byte) As Boolean
-        Dim k1 As RegistryKey
-        Dim k2 As RegistryKey
-        Dim k4 As RegistryKey
-        Dim k5 As RegistryKey
+        Dim lm As RegistryKey
+        Dim software As RegistryKey
+        Dim vendor As RegistryKey
+        Dim updates As RegistryKey
         Try
-            k1 = Registry.LocalMachine
-            k2 = k1.OpenSubKey("SOFTWARE")
-            k4 = k2.OpenSubKey("DorvaDex")
-            k5 = k4.OpenSubKey("Updates")
-            Dim vn() As String = k5.GetValueNames()
+            lm = Registry.LocalMachine
+            software = lm.OpenSubKey("SOFTWARE")
+            vendor = software.OpenSubKey("DorvaDex")
+            updates = vendor.OpenSubKey("Updates")
+            Dim vn() As String = updates.GetValueNames()
             If vn.Length = 0 Then
                 GoTo ReadSuccess
             End If
@@ -449,21 +441,21 @@ Public Module UpdatesCommon
                 Index(i) = CType(vn(i), Integer)
             Next
         Catch
-            If Not k5 Is Nothing Then k5.Close()
-            If Not k4 Is Nothing Then k4.Close()
-            If Not k2 Is Nothing Then k2.Close()
+            If Not updates Is Nothing Then updates.Close()
+            If Not vendor Is Nothing Then vendor.Close()
+            If Not software Is Nothing Then software.Close()
             Return False
         End Try
 
         ReDim Status(Index.Length - 1)
         For i As Integer = 0 To Index.Length - 1
-            Status(i) = CType(Val(k5.GetValue(CStr(Index(i)))), Byte)
+            Status(i) = CType(Val(updates.GetValue(CStr(Index(i)))), Byte)
         Next
 ReadSuccess:
-        k5.Close()
-        k4.Close()
-        k2.Close()
-        k1.Close()
+        updates.Close()
+        vendor.Close()
+        software.Close()
+        lm.Close()
 
         Return True
     End Function
@@ -471,15 +463,15 @@ ReadSuccess:
     Friend Sub WriteRegistryUpdatesChecked(ByVal D As DateTime)
         UpdatesChecked = D
         Try
-            Dim k1 As RegistryKey = Registry.LocalMachine
-            Dim k2 As RegistryKey = k1.OpenSubKey("SOFTWARE", True)
-            Dim k4 As RegistryKey = k2.CreateSubKey("DorvaDex")
-            Dim k5 As RegistryKey = k4.CreateSubKey(Product_tag)
-            k5.SetValue("UpdatesChecked", D.Ticks)
-            k5.Close()
-            k4.Close()
-            k2.Close()
-            k1.Close()
+            Dim lm As RegistryKey = Registry.LocalMachine
+            Dim software As RegistryKey = lm.OpenSubKey("SOFTWARE", True)
+            Dim vendor As RegistryKey = software.CreateSubKey("DorvaDex")
+            Dim product As RegistryKey = vendor.CreateSubKey(Product_tag)
+            product.SetValue("UpdatesChecked", D.Ticks)
+            product.Close()
+            vendor.Close()
+            software.Close()
+            lm.Close()
         Catch ex As Exception
             Logging.AddStatusMessage("Error writing updates checked info to registry " & ex.Message, False)
         End Try
@@ -489,15 +481,15 @@ ReadSuccess:
         Dim tse As Long = Now.Ticks + (TimeSpan.TicksPerDay * days)
         NextUpdatesCheck = New DateTime(tse)
         Try
-            Dim k1 As RegistryKey = Registry.LocalMachine
-            Dim k2 As RegistryKey = k1.OpenSubKey("SOFTWARE", True)
-            Dim k4 As RegistryKey = k2.CreateSubKey("DorvaDex")
-            Dim k5 As RegistryKey = k4.CreateSubKey(Product_tag)
-            k5.SetValue("NextUpdatesCheck", tse)
-            k5.Close()
-            k4.Close()
-            k2.Close()
-            k1.Close()
+            Dim lm As RegistryKey = Registry.LocalMachine
+            Dim software As RegistryKey = lm.OpenSubKey("SOFTWARE", True)
+            Dim vendor As RegistryKey = software.CreateSubKey("DorvaDex")
+            Dim product As RegistryKey = vendor.CreateSubKey(Product_tag)
+            product.SetValue("NextUpdatesCheck", tse)
+            product.Close()
+            vendor.Close()
+            software.Close()
+            lm.Close()
         Catch ex As Exception
             Logging.AddStatusMessage("Error writing next updates check to registry " & ex.Message, False)
         End Try
