@@ -105,10 +105,10 @@ Public Class Startup
         'set up log file for use by all other threads
         Logging.SetupLogFile()
         Dim s, head, command_line As String
-        Dim mystring() As String
+        Dim switches() As String
         Dim ASM As System.Reflection.Assembly
         Dim mystream As System.IO.Stream
-        Dim parameter As String = " "
+        Dim separator As String = " "
 
 
         'get product version from assembly info instad of as a constant as this can get out of date
@@ -121,8 +121,8 @@ Public Class Startup
         command_line = Microsoft.VisualBasic.Command()
         ' Splitting on single spaces turns repeated spaces into empty entries, which Case ""
         ' ignores.
-        mystring = command_line.ToUpper.Split(parameter.ToCharArray)
-        For Each s In mystring
+        switches = command_line.ToUpper.Split(separator.ToCharArray)
+        For Each s In switches
             Select Case s.ToUpper
                 Case "/START"
                     command_line_start_engine = True
